@@ -1,0 +1,25 @@
+using System.IO;
+using Android.Webkit;
+using Java.IO;
+using Microsoft.AppCenter.Crashes;
+
+namespace FileTransferApp.Droid.Services
+{
+    public static class FileHelpers
+    {
+        /// <summary>
+        /// Null or missing entries are not visible. Otherwise an entry is visible unless the Hidden
+        /// attribute is set.
+        /// </summary>
+        public static bool IsVisible(this FileSystemInfo fsi)
+        {
+
+            if (fsi == null || !fsi.Exists)
+                return false;
+
+            bool IsHiddenFile = (fsi.Attributes & FileAttributes.Hidden) == FileAttributes.Hidden;
+
+            return !IsHiddenFile;
+        }    
+    }
+}

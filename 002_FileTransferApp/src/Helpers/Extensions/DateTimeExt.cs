@@ -1,0 +1,27 @@
+using System;
+
+namespace FileTransferApp.Helpers.Extensions
+{
+
+    public static class DateTimeExt
+    {
+        public static string GetDTTM(this DateTime dt)
+        {
+            try
+            {
+                return dt.ToString("yyyyMMddhhmm");
+            }
+            catch
+            {
+                try
+                {
+                    return dt.Ticks.ToString();
+                }
+                catch
+                {
+                    return "";
+                }
+            }
+        }
+    }
+}
