@@ -1,4 +1,3 @@
-using CVData.Contracts.S3;
 using FileTransferApp.ViewModels;
 using Xamarin.Forms;
 using Xamarin.Forms.Xaml;

@@ -5,7 +5,7 @@ using Xamarin.Forms.Xaml;
 using Microsoft.AppCenter.Analytics;
 using Xamarin.Essentials;
 using FileTransferApp.Helpers.Utils;
-using FileTransferApp.Helpers.Constants;
+using static FileTransferApp.Helpers.Constants;
 
 namespace FileTransferApp.Pages
 {

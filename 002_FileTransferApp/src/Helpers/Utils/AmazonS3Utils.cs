@@ -7,6 +7,7 @@ using Amazon.S3.Transfer;
 using CVData.Contracts.Models;
 using Xamarin.Essentials;
 using System.IO;
+using File = System.IO.File;
 using Microsoft.AppCenter.Crashes;
 using FileTransferApp.DepService;
 using System.Threading.Tasks;

@@ -5,7 +5,6 @@ using System.IO;
 using System.Linq;
 using System.Threading.Tasks;
 using FileTransferApp.DepService;
-using FileTransferApp.ModelContcts;
 using FileTransferApp.Translation;
 using FileTransferApp.Views;
 using Microsoft.AppCenter;
@@ -20,7 +19,7 @@ namespace FileTransferApp.Helpers.Utils
     {
         public static bool  LogToService { get; set; }
 
-        public static void PreventButtonClickFor(Button btn, double milSecs)
+        public static void PreventButtonClickFor(Button btn, double milSecs = 1000)
         {
             btn.IsEnabled = false;
             Device.StartTimer(TimeSpan.FromMilliseconds(milSecs), () =>

@@ -1,10 +1,8 @@
 using AsyncAwaitBestPractices.MVVM;
-using CVData.Contracts.Contracts;
 using FileTransferApp.DepService;
 using FileTransferApp.Helpers.Utils;
 using FileTransferApp.Models;
 using FileTransferApp.Translation;
-using FileTransferApp.Views.ContentHelper;
 using FileTransferApp.Views.ViewPages.Contacts;
 using Microsoft.AppCenter.Analytics;
 using System;
@@ -13,7 +11,6 @@ using System.Linq;
 using System.Threading.Tasks;
 using System.Windows.Input;
 using Xamarin.Forms;
-using static FileTransferApp.ViewModels.ViewPages.ClipContactsVM;
 using FileTransferApp.ViewModels.Utils;
 using System.Collections.ObjectModel;
 

@@ -6,7 +6,6 @@ using FileTransferApp.Helpers;
 using FileTransferApp.Helpers.Utils;
 using FileTransferApp.Models;
 using FileTransferApp.Views.ViewPages;
-using FileTransferApp.VMHelpers;
 using Microsoft.AppCenter.Analytics;
 using Newtonsoft.Json;
 using Xamarin.Essentials;

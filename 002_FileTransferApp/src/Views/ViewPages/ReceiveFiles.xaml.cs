@@ -1,0 +1,15 @@
+using Xamarin.Forms;
+using Xamarin.Forms.Xaml;
+
+namespace FileTransferApp.Views.ViewPages
+{
+    [XamlCompilation(XamlCompilationOptions.Compile)]
+    public partial class ReceiveFiles : ContentView
+    {
+        public ReceiveFiles(FileTransferApp.ViewModels.ViewPages.ReceiveFilesVM vm)
+        {
+            InitializeComponent();
+            BindingContext = vm;
+        }
+    }
+}
