@@ -1,0 +1,180 @@
+using System;
+using System.Collections.Generic;
+using System.Diagnostics;
+using System.IO;
+using System.Linq;
+using System.Net;
+using System.Net.Http;
+using System.Net.Sockets;
+using System.Text;
+using System.Threading;
+using Amazon.S3;
+using Amazon.S3.Model;
+using Xunit;
+
+namespace Phone.Tests
+{
+    /// <summary>The data service stand-in and moto's S3 server on free ports, shared by the tests.</summary>
+    public class Servers : IDisposable
+    {
+        public string CVDataUrl { get; }
+        public string S3Url { get; }
+        public string Root { get; } = Directory.CreateTempSubdirectory("phones-").FullName;
+        public string Outbox => Path.Combine(Root, "outbox");
+        readonly CVDataService service;
+        readonly Process moto;
+
+        public static int FreePort()
+        {
+            var probe = new TcpListener(IPAddress.Loopback, 0);
+            probe.Start();
+            var port = ((IPEndPoint)probe.LocalEndpoint).Port;
+            probe.Stop();
+            return port;
+        }
+
+        public Servers()
+        {
+            var port = FreePort();
+            var settings = Path.Combine(AppContext.BaseDirectory, "settings.json");
+            service = new CVDataService(port, Outbox, settings);
+            service.Start();
+            CVDataUrl = $"http://127.0.0.1:{port}";
+            var s3Port = FreePort();
+            S3Url = $"http://127.0.0.1:{s3Port}";
+            moto = Process.Start(new ProcessStartInfo("moto_server", $"-H 127.0.0.1 -p {s3Port}") { RedirectStandardError = true, RedirectStandardOutput = true });
+            moto.ErrorDataReceived += (s, e) => { };
+            moto.BeginErrorReadLine();
+            moto.BeginOutputReadLine();
+            using var http = new HttpClient();
+            for (int i = 0; i < 100; i++)
+            {
+                try { if (http.GetAsync(S3Url + "/moto-api/").Result.IsSuccessStatusCode) break; } catch { }
+                Thread.Sleep(200);
+            }
+            using var s3 = new AmazonS3Client("testing", "testing", new AmazonS3Config { ServiceURL = S3Url, ForcePathStyle = true });
+            s3.PutBucketAsync("tc2photos").Wait();
+        }
+
+        public PhoneProcess StartPhone(string name) => new PhoneProcess(Path.Combine(Root, name), this);
+
+        public void Dispose()
+        {
+            service.Stop();
+            try { moto.Kill(true); } catch { }
+        }
+    }
+
+    /// <summary>A phone stand-in process: its screens are read from its output, lines are sent as a user types them.</summary>
+    public class PhoneProcess : IDisposable
+    {
+        public string Folder { get; }
+        readonly Process process;
+        readonly List<string> screens = new List<string>();
+        readonly StringBuilder current = new StringBuilder();
+        public readonly StringBuilder Log = new StringBuilder();
+
+        public PhoneProcess(string folder, Servers servers)
+        {
+            Folder = folder;
+            var dll = Path.Combine(AppContext.BaseDirectory, "Phone.dll");
+            var info = new ProcessStartInfo("dotnet", $"\"{dll}\" \"{folder}\"")
+            {
+                RedirectStandardInput = true, RedirectStandardOutput = true, RedirectStandardError = true, UseShellExecute = false
+            };
+            info.Environment["CVDATA_URL"] = servers.CVDataUrl;
+            info.Environment["AWS_ENDPOINT_URL_S3"] = servers.S3Url;
+            process = new Process { StartInfo = info };
+            process.OutputDataReceived += (s, e) =>
+            {
+                if (e.Data == null) return;
+                lock (screens)
+                {
+                    if (e.Data == "----") { screens.Add(current.ToString()); current.Clear(); Monitor.PulseAll(screens); }
+                    else current.AppendLine(e.Data);
+                }
+            };
+            process.ErrorDataReceived += (s, e) => { lock (Log) Log.AppendLine(e.Data); };
+            Directory.CreateDirectory(folder);
+        }
+
+        public PhoneProcess Start()
+        {
+            process.Start();
+            process.BeginOutputReadLine();
+            process.BeginErrorReadLine();
+            return this;
+        }
+
+        public string Screen { get { lock (screens) return screens.LastOrDefault() ?? ""; } }
+
+        /// <summary>Waits until the screen shown contains every text given, and returns it.</summary>
+        public string WaitFor(params string[] texts) => WaitFor(TimeSpan.FromSeconds(60), texts);
+
+        public string WaitFor(TimeSpan timeout, params string[] texts) => WaitUntil(timeout, screen => texts.All(screen.Contains), string.Join(", ", texts));
+
+        /// <summary>The reference number that the screen shows, once it shows one.</summary>
+        public string WaitForCode()
+        {
+            string Code(string screen) => screen.Split('\n').Select(l => l.Trim()).FirstOrDefault(l => l.Length == 6 && l.All(char.IsDigit));
+            return Code(WaitUntil(TimeSpan.FromSeconds(60), screen => Code(screen) != null, "a reference number"));
+        }
+
+        public string WaitUntil(TimeSpan timeout, Func<string, bool> shows, string what)
+        {
+            var end = DateTime.Now + timeout;
+            lock (screens)
+            {
+                while (true)
+                {
+                    var last = screens.LastOrDefault() ?? "";
+                    if (shows(last)) return last;
+                    var left = end - DateTime.Now;
+                    if (left <= TimeSpan.Zero || !Monitor.Wait(screens, left))
+                        throw new Xunit.Sdk.XunitException($"Screen never showed [{what}]. Last screen:\n{last}\nLog:\n{Log}");
+                }
+            }
+        }
+
+        public void Send(string line)
+        {
+            process.StandardInput.WriteLine(line);
+            process.StandardInput.Flush();
+        }
+
+        /// <summary>Waits for the screen to show a button or row with this text, then taps it.</summary>
+        public void Tap(string label)
+        {
+            WaitFor("] " + label);
+            Send(label);
+        }
+
+        /// <summary>Types into the first entry of the screen.</summary>
+        public void Type(string text)
+        {
+            var screen = WaitFor(": ");
+            var line = screen.Split('\n').First(l => l.StartsWith("[") && l.Contains(": "));
+            Send(line.Substring(1, line.IndexOf(']') - 1) + " " + text);
+        }
+
+        /// <summary>From a new phone to Home: both permissions granted as a user would.</summary>
+        public PhoneProcess ToHome()
+        {
+            Start();
+            Tap("Next");
+            Tap("Allow");
+            Tap("Next");
+            Tap("Allow");
+            WaitFor("==== Home ====");
+            return this;
+        }
+
+        public void Dispose()
+        {
+            try { process.Kill(true); } catch { }
+        }
+    }
+
+    [CollectionDefinition("phones")]
+    public class PhonesCollection : ICollectionFixture<Servers> { }
+}
