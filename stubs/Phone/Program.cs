@@ -21,10 +21,19 @@ namespace Phone
     {
         public static void Main(string[] args)
         {
-            var folder = new PhoneFolder(args[0]);
+            var command = Start(args[0], Console.Out);
+            string line;
+            while ((line = Console.ReadLine()) != null && command(line)) { }
+        }
+
+        /// <summary>Starts the app on a phone over the folder; screens go to output. Returns what
+        /// carries out a line typed by the user (false once the user quits).</summary>
+        public static Func<string, bool> Start(string phoneFolder, TextWriter output)
+        {
+            var folder = new PhoneFolder(phoneFolder);
             Environment.SetEnvironmentVariable("PHONE_STORAGE_DIR", folder.Root);
             var loop = new MainLoop();
-            var screen = new Screen(Console.Out);
+            var screen = new Screen(output);
             loop.Idle = screen.Refresh;
             loop.Start();
             loop.Send(_ =>
@@ -40,13 +49,12 @@ namespace Phone
                 new App();
                 PollPushes(loop, files.GetPushToken());
             }, null);
-            string line;
-            while ((line = Console.ReadLine()) != null)
+            return line =>
             {
                 var keepGoing = true;
                 loop.Send(_ => keepGoing = screen.Command(line), null);
-                if (!keepGoing) break;
-            }
+                return keepGoing;
+            };
         }
 
         /// <summary>Each push to this phone's token arrives as the app's message of that name.</summary>

@@ -64,7 +64,7 @@ namespace Phone
         void Show(Page page)
         {
             if (!shown.Add(page)) return;
-            typeof(VisualElement).GetProperty("IsPlatformEnabled", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).SetValue(page, true);
+            typeof(VisualElement).GetProperty("IsPlatformEnabled", System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).SetValue(page, true);
             page.SendAppearing();
         }
 

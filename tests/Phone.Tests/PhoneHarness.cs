@@ -56,7 +56,12 @@ namespace Phone.Tests
             s3.PutBucketAsync("tc2photos").Wait();
         }
 
-        public PhoneProcess StartPhone(string name) => new PhoneProcess(Path.Combine(Root, name), this);
+        public PhoneProcess StartPhone(string name) => new PhoneProcess(Path.Combine(Root, name + "-" + Guid.NewGuid().ToString("N")), this);
+
+        InProcessPhone inProcess;
+
+        /// <summary>The in-process phone, started once and shared.</summary>
+        public InProcessPhone InProcess => inProcess ??= (InProcessPhone)new InProcessPhone(this).ToHome();
 
         public void Dispose()
         {
@@ -65,44 +70,31 @@ namespace Phone.Tests
         }
     }
 
-    /// <summary>A phone stand-in process: its screens are read from its output, lines are sent as a user types them.</summary>
-    public class PhoneProcess : IDisposable
+    /// <summary>A phone as a user sees it: its screens are read as they are printed, lines are sent as a user types them.</summary>
+    public abstract class PhoneDriver : IDisposable
     {
-        public string Folder { get; }
-        readonly Process process;
+        public string Folder { get; protected set; }
         readonly List<string> screens = new List<string>();
         readonly StringBuilder current = new StringBuilder();
         public readonly StringBuilder Log = new StringBuilder();
 
-        public PhoneProcess(string folder, Servers servers)
+        protected void OnLine(string line)
         {
-            Folder = folder;
-            var dll = Path.Combine(AppContext.BaseDirectory, "Phone.dll");
-            var info = new ProcessStartInfo("dotnet", $"\"{dll}\" \"{folder}\"")
+            if (line == null) return;
+            lock (screens)
             {
-                RedirectStandardInput = true, RedirectStandardOutput = true, RedirectStandardError = true, UseShellExecute = false
-            };
-            info.Environment["CVDATA_URL"] = servers.CVDataUrl;
-            info.Environment["AWS_ENDPOINT_URL_S3"] = servers.S3Url;
-            process = new Process { StartInfo = info };
-            process.OutputDataReceived += (s, e) =>
-            {
-                if (e.Data == null) return;
-                lock (screens)
-                {
-                    if (e.Data == "----") { screens.Add(current.ToString()); current.Clear(); Monitor.PulseAll(screens); }
-                    else current.AppendLine(e.Data);
-                }
-            };
-            process.ErrorDataReceived += (s, e) => { lock (Log) Log.AppendLine(e.Data); };
-            Directory.CreateDirectory(folder);
+                if (line == "----") { screens.Add(current.ToString()); current.Clear(); Monitor.PulseAll(screens); }
+                else current.AppendLine(line);
+            }
         }
 
-        public PhoneProcess Start()
+        public abstract void Send(string line);
+
+        protected abstract void Launch();
+
+        public PhoneDriver Start()
         {
-            process.Start();
-            process.BeginOutputReadLine();
-            process.BeginErrorReadLine();
+            Launch();
             return this;
         }
 
@@ -136,16 +128,23 @@ namespace Phone.Tests
             }
         }
 
-        public void Send(string line)
+        /// <summary>Waits until the phone's log holds the text.</summary>
+        public void WaitForLog(string text)
         {
-            process.StandardInput.WriteLine(line);
-            process.StandardInput.Flush();
+            var end = DateTime.Now.AddSeconds(60);
+            while (!LogText.Contains(text))
+            {
+                if (DateTime.Now > end) throw new Xunit.Sdk.XunitException($"Log never showed [{text}]:\n{LogText}");
+                Thread.Sleep(100);
+            }
         }
+
+        public string LogText { get { lock (Log) return Log.ToString(); } }
 
         /// <summary>Waits for the screen to show a button or row with this text, then taps it.</summary>
         public void Tap(string label)
         {
-            WaitFor("] " + label);
+            WaitFor("] " + label + Environment.NewLine);
             Send(label);
         }
 
@@ -158,7 +157,7 @@ namespace Phone.Tests
         }
 
         /// <summary>From a new phone to Home: both permissions granted as a user would.</summary>
-        public PhoneProcess ToHome()
+        public PhoneDriver ToHome()
         {
             Start();
             Tap("Next");
@@ -169,10 +168,81 @@ namespace Phone.Tests
             return this;
         }
 
-        public void Dispose()
+        public virtual void Dispose() { }
+    }
+
+    /// <summary>A phone stand-in in its own process.</summary>
+    public class PhoneProcess : PhoneDriver
+    {
+        readonly Process process;
+
+        public PhoneProcess(string folder, Servers servers)
+        {
+            Folder = folder;
+            Directory.CreateDirectory(folder);
+            var dll = Path.Combine(AppContext.BaseDirectory, "Phone.dll");
+            var info = new ProcessStartInfo("dotnet", $"\"{dll}\" \"{folder}\"")
+            {
+                RedirectStandardInput = true, RedirectStandardOutput = true, RedirectStandardError = true, UseShellExecute = false
+            };
+            info.Environment["CVDATA_URL"] = servers.CVDataUrl;
+            info.Environment["AWS_ENDPOINT_URL_S3"] = servers.S3Url;
+            process = new Process { StartInfo = info };
+            process.OutputDataReceived += (s, e) => OnLine(e.Data);
+            process.ErrorDataReceived += (s, e) => { lock (Log) Log.AppendLine(e.Data); };
+        }
+
+        protected override void Launch()
+        {
+            process.Start();
+            process.BeginOutputReadLine();
+            process.BeginErrorReadLine();
+        }
+
+        public override void Send(string line)
+        {
+            process.StandardInput.WriteLine(line);
+            process.StandardInput.Flush();
+        }
+
+        public override void Dispose()
         {
             try { process.Kill(true); } catch { }
         }
+    }
+
+    /// <summary>The one phone that runs inside the test process (Xamarin.Forms keeps its state in
+    /// statics), so that a test can make calls of its own into it, such as the billing stand-in's.</summary>
+    public class InProcessPhone : PhoneDriver
+    {
+        Func<string, bool> command;
+        readonly Servers servers;
+
+        public InProcessPhone(Servers servers)
+        {
+            this.servers = servers;
+            Folder = Path.Combine(servers.Root, "in-process");
+        }
+
+        class LineWriter : TextWriter
+        {
+            readonly Action<string> line;
+            public LineWriter(Action<string> line) => this.line = line;
+            public override Encoding Encoding => Encoding.UTF8;
+            public override void WriteLine(string value)
+            {
+                foreach (var part in value.Split(Environment.NewLine)) line(part);
+            }
+        }
+
+        protected override void Launch()
+        {
+            Environment.SetEnvironmentVariable("CVDATA_URL", servers.CVDataUrl);
+            Environment.SetEnvironmentVariable("AWS_ENDPOINT_URL_S3", servers.S3Url);
+            command = Program.Start(Folder, new LineWriter(OnLine));
+        }
+
+        public override void Send(string line) => command(line);
     }
 
     [CollectionDefinition("phones")]

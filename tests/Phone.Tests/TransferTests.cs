@@ -14,8 +14,8 @@ namespace Phone.Tests
         [Fact]
         public void P5_P6_TwoPhotosGoFromPhoneAToPhoneBByteForByte()
         {
-            using var a = servers.StartPhone("A-" + System.Guid.NewGuid().ToString("N"));
-            using var b = servers.StartPhone("B-" + System.Guid.NewGuid().ToString("N"));
+            using var a = servers.StartPhone("A");
+            using var b = servers.StartPhone("B");
             var pictures = Path.Combine(a.Folder, "storage", "Pictures");
             Directory.CreateDirectory(pictures);
             var random = new System.Random(5);

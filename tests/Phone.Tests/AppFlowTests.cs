@@ -1,0 +1,125 @@
+using System;
+using System.IO;
+using System.Linq;
+using Xunit;
+
+namespace Phone.Tests
+{
+    /// <summary>Jobs P1-P3, P9, P10 of a locked phone, each through App as the phone stand-in starts it.</summary>
+    [Collection("phones")]
+    public class AppFlowTests
+    {
+        readonly Servers servers;
+
+        public AppFlowTests(Servers servers) => this.servers = servers;
+
+        [Fact]
+        public void P1_StartLoadsSettingsAndGoesFromWelcomeToHome()
+        {
+            using var phone = servers.StartPhone("start");
+            File.WriteAllText(Path.Combine(phone.Folder, "permissions.txt"), "files\ncontacts\n");
+            phone.Start();
+            phone.WaitFor("==== Welcome ====", "(busy)", "Contacts & File Transfer Wizard");
+            phone.WaitFor("==== Home ====", "[1] Send Photos", "Unlock Unlimited");
+            phone.WaitForLog("[analytics] Settings applied Unlocked=False, CollectReviews=False");
+        }
+
+        [Fact]
+        public void P2_PermissionScreensStayUntilGrantedAndMoveOnByThemselves()
+        {
+            using var phone = servers.StartPhone("permissions");
+            phone.Start();
+            phone.WaitFor("Contacts Permission");
+            phone.Tap("Next");
+            phone.Tap("Deny");
+            phone.WaitFor("Please allow this app to access your contacts", "[1] Next");
+            phone.Tap("Next");
+            phone.Tap("Allow");
+            phone.WaitFor("Permissions", "Please allow this app to access your files");
+            phone.Tap("Next");
+            phone.Tap("Allow");
+            phone.WaitFor("==== Home ====");
+        }
+
+        [Fact]
+        public void P3_GalleryPicksKeepTheFreeLimitsAndAnEmptyPickIsRefused()
+        {
+            using var phone = servers.StartPhone("gallery");
+            var pictures = Path.Combine(phone.Folder, "storage", "Pictures");
+            Directory.CreateDirectory(pictures);
+            for (int i = 0; i < 22; i++)
+                File.WriteAllBytes(Path.Combine(pictures, $"p{i:00}.jpg"), new byte[] { 1, 2, 3 });
+            using (var big = File.Create(Path.Combine(pictures, "big.jpg")))
+                big.SetLength(10000001);
+            phone.ToHome();
+            phone.Tap("Send Photos");
+            phone.WaitFor("You are not on WiFi");
+            phone.Tap("Next");
+            phone.Tap("Send Photos");
+            phone.WaitFor("==== ChooseFiles ====", "0 Files Selected");
+            phone.Tap("Next");
+            phone.WaitFor("? 0 Files selected: Please select files to proceed");
+            phone.Tap("Ok");
+            phone.Tap("Select Files");
+            phone.WaitFor("? Free Version Limitation: 3 files were excluded, unlock full version to lift all limitations");
+            phone.Tap("Ok");
+            phone.WaitFor("20 Files Selected");
+        }
+
+        [Fact]
+        public void P3_FilePickerBrowsesFoldersTogglesSelectsAllAndContinues()
+        {
+            using var phone = servers.StartPhone("picker");
+            var download = Path.Combine(phone.Folder, "storage", "Download");
+            Directory.CreateDirectory(download);
+            File.WriteAllText(Path.Combine(download, "a.txt"), "a");
+            File.WriteAllText(Path.Combine(download, "b.txt"), "bb");
+            File.WriteAllText(Path.Combine(download, ".hidden"), "h");
+            phone.ToHome();
+            phone.Tap("Send Files");
+            phone.Tap("Next");
+            phone.Tap("Send Files");
+            phone.Tap("Select Files");
+            phone.WaitFor("==== AndroidFileSelectModal ====", "0 Selected");
+            Assert.DoesNotContain("..", phone.Screen);
+            phone.Tap("<folder> Download");
+            var listing = phone.WaitFor("<folder> ..", "<unchecked> <file> a.txt", "<unchecked> <file> b.txt");
+            Assert.DoesNotContain(".hidden", listing);
+            phone.Tap("<unchecked> <file> a.txt");
+            phone.WaitFor("1 Selected", "<checked> <file> a.txt");
+            phone.Tap("<checked> <file> a.txt");
+            phone.WaitFor("0 Selected", "<unchecked> <file> a.txt");
+            phone.Tap("Select All");
+            phone.WaitFor("2 Selected", "<checked> <file> b.txt");
+            phone.Tap("<folder> ..");
+            phone.WaitUntil(TimeSpan.FromSeconds(30), s => s.Contains("<folder> Download") && !s.Contains("<folder> .."), "the storage root");
+            phone.Tap("Continue");
+            phone.WaitFor("==== ChooseFiles ====", "2 Files Selected");
+        }
+
+        [Fact]
+        public void P9_UnlockThroughTheStoreStaysLockedWhenUnpaid()
+        {
+            using var phone = servers.StartPhone("locked");
+            phone.ToHome();
+            phone.Tap("Send Contacts");
+            phone.WaitFor("==== UnlockModal ====", "Unlock 1.99", "Restore Purchase");
+            phone.Tap("Unlock 1.99");
+            phone.Tap("Restore Purchase");
+            phone.Tap("Privacy Policy");
+            phone.Tap("Close");
+            phone.WaitFor("==== Home ====", "Unlock Unlimited");
+            phone.WaitForLog("[launcher] open http://apps.example/file-transfer-privacy-policy/");
+            Assert.DoesNotContain("Unlocked", phone.LogText.Replace("Unlocked=False", ""));
+        }
+
+        [Fact]
+        public void P10_RateOpensTheStoreAddress()
+        {
+            using var phone = servers.StartPhone("rate");
+            phone.ToHome();
+            phone.Tap("Rate This App");
+            phone.WaitForLog("[launcher] open https://play.google.com/store/apps/details?id=com.example.filetransfer");
+        }
+    }
+}
