@@ -52,11 +52,27 @@ namespace Phone.Tests
                 try { if (http.GetAsync(S3Url + "/moto-api/").Result.IsSuccessStatusCode) break; } catch { }
                 Thread.Sleep(200);
             }
-            using var s3 = new AmazonS3Client("testing", "testing", new AmazonS3Config { ServiceURL = S3Url, ForcePathStyle = true });
+            CreateBucket();
+        }
+
+        public AmazonS3Client S3() => new AmazonS3Client("testing", "testing", new AmazonS3Config { ServiceURL = S3Url, ForcePathStyle = true });
+
+        public void CreateBucket()
+        {
+            using var s3 = S3();
             s3.PutBucketAsync("tc2photos").Wait();
         }
 
-        public PhoneProcess StartPhone(string name) => new PhoneProcess(Path.Combine(Root, name + "-" + Guid.NewGuid().ToString("N")), this);
+        /// <summary>Takes the bucket away, so that every transfer fails until it is created again.</summary>
+        public void DeleteBucket()
+        {
+            using var s3 = S3();
+            foreach (var o in s3.ListObjectsAsync("tc2photos").Result.S3Objects)
+                s3.DeleteObjectAsync("tc2photos", o.Key).Wait();
+            s3.DeleteBucketAsync("tc2photos").Wait();
+        }
+
+        public PhoneProcess StartPhone(string name, string cvDataUrl = null) => new PhoneProcess(Path.Combine(Root, name + "-" + Guid.NewGuid().ToString("N")), this, cvDataUrl);
 
         InProcessPhone inProcess;
 
@@ -151,9 +167,21 @@ namespace Phone.Tests
         /// <summary>Types into the first entry of the screen.</summary>
         public void Type(string text)
         {
-            var screen = WaitFor(": ");
-            var line = screen.Split('\n').First(l => l.StartsWith("[") && l.Contains(": "));
+            bool IsEntry(string l) => l.StartsWith("[") && l.Contains(": ");
+            var screen = WaitUntil(TimeSpan.FromSeconds(60), s => s.Split('\n').Any(IsEntry), "an entry");
+            var line = screen.Split('\n').First(IsEntry);
             Send(line.Substring(1, line.IndexOf(']') - 1) + " " + text);
+        }
+
+        /// <summary>Taps a Home button that first asks for consent when not on Wi-Fi (once a run).</summary>
+        public void TapPastWifiConsent(string label, string nextScreen)
+        {
+            Tap(label);
+            var screen = WaitUntil(TimeSpan.FromSeconds(60), s => s.Contains("You are not on WiFi") || s.Contains(nextScreen), nextScreen);
+            if (!screen.Contains("You are not on WiFi")) return;
+            Tap("Next");
+            Tap(label);
+            WaitFor(nextScreen);
         }
 
         /// <summary>From a new phone to Home: both permissions granted as a user would.</summary>
@@ -176,7 +204,7 @@ namespace Phone.Tests
     {
         readonly Process process;
 
-        public PhoneProcess(string folder, Servers servers)
+        public PhoneProcess(string folder, Servers servers, string cvDataUrl = null)
         {
             Folder = folder;
             Directory.CreateDirectory(folder);
@@ -185,7 +213,7 @@ namespace Phone.Tests
             {
                 RedirectStandardInput = true, RedirectStandardOutput = true, RedirectStandardError = true, UseShellExecute = false
             };
-            info.Environment["CVDATA_URL"] = servers.CVDataUrl;
+            info.Environment["CVDATA_URL"] = cvDataUrl ?? servers.CVDataUrl;
             info.Environment["AWS_ENDPOINT_URL_S3"] = servers.S3Url;
             process = new Process { StartInfo = info };
             process.OutputDataReceived += (s, e) => OnLine(e.Data);

@@ -44,6 +44,69 @@ namespace Phone.Tests
             b.WaitFor(System.TimeSpan.FromSeconds(90), "Successfully received 2 files");
             foreach (var name in new[] { "one.jpg", "two.jpg" })
                 Assert.Equal(File.ReadAllBytes(Path.Combine(pictures, name)), File.ReadAllBytes(Path.Combine(b.Folder, "storage", "Pictures", name)));
+            a.WaitForLog("[ads] interstitial requested");
+            b.WaitForLog("[ads] interstitial requested");
+            a.Tap("Next");
+            a.WaitFor("==== Home ====");
+        }
+
+        /// <summary>Phone A picks one photo and shows its reference number; the receiver's lookup
+        /// (as phone B's Receive makes it) pushes StartUpload to A.</summary>
+        PhoneProcess UploadingPhone(string name)
+        {
+            var a = servers.StartPhone(name);
+            var pictures = Path.Combine(a.Folder, "storage", "Pictures");
+            Directory.CreateDirectory(pictures);
+            File.WriteAllBytes(Path.Combine(pictures, "only.jpg"), new byte[] { 1, 2, 3, 4 });
+            a.ToHome();
+            a.TapPastWifiConsent("Send Photos", "==== ChooseFiles ====");
+            a.Tap("Select Files");
+            a.WaitFor("1 Files Selected");
+            a.Tap("Next");
+            var code = a.WaitForCode();
+            using var http = new System.Net.Http.HttpClient();
+            http.GetStringAsync($"{servers.CVDataUrl}/jobs/{code}?pushToken=receiver&deviceType=Android").Wait();
+            a.WaitFor("==== UploadFiles ====");
+            return a;
+        }
+
+        [Fact]
+        public void P5_AFailedUploadIsQueuedAgain()
+        {
+            servers.DeleteBucket();
+            try
+            {
+                using var a = UploadingPhone("retry");
+                System.Threading.Thread.Sleep(2000);
+                servers.CreateBucket();
+                a.WaitFor(System.TimeSpan.FromSeconds(60), "Sending 1 files finished");
+            }
+            finally
+            {
+                try { servers.CreateBucket(); } catch { }
+            }
+        }
+
+        [Fact]
+        public void P5_CancelAsksThenHaltsTheJob()
+        {
+            servers.DeleteBucket();
+            try
+            {
+                using var a = UploadingPhone("cancel");
+                a.Tap("Cancel");
+                a.WaitFor("? Are you sure?: Transfer will be canceled");
+                a.Tap("Yes");
+                a.WaitFor("==== Home ====");
+                servers.CreateBucket();
+                // An upload already under way may still end, but the halted job never reports finishing.
+                System.Threading.Thread.Sleep(15000);
+                Assert.StartsWith("==== Home ====", a.Screen);
+            }
+            finally
+            {
+                try { servers.CreateBucket(); } catch { }
+            }
         }
     }
 }

@@ -1,0 +1,152 @@
+using System;
+using System.IO;
+using System.Linq;
+using FileTransferApp.Pages;
+using Newtonsoft.Json;
+using Plugin.InAppBilling;
+using Xamarin.Forms;
+using Xunit;
+
+namespace Phone.Tests
+{
+    /// <summary>Jobs P7, P8, P10 (help), P11 and the rules of the remote settings.</summary>
+    [Collection("phones")]
+    public class ContactsTests
+    {
+        readonly Servers servers;
+
+        public ContactsTests(Servers servers) => this.servers = servers;
+
+        /// <summary>The in-process phone, bought through the billing stand-in by this test's own call.</summary>
+        InProcessPhone UnlockedPhone()
+        {
+            var phone = servers.InProcess;
+            if (!FileTransferApp.Helpers.Utils.CVBilling.IsFullyUnlocked)
+            {
+                CrossInAppBilling.Current.RecordPurchaseForTest("unlockunlimited");
+                phone.Send("Previous");
+                phone.Tap("Unlock Unlimited");
+                phone.Tap("Unlock 1.99");
+                phone.WaitFor("? Enjoy full experience: Unlock Successful");
+                phone.Tap("Ok");
+                phone.WaitFor("==== Home ====");
+            }
+            return phone;
+        }
+
+        [Fact]
+        public void P7_P8_PickedContactsGoToAnotherPhoneByTheirCode()
+        {
+            var sender = servers.InProcess;
+            File.WriteAllText(Path.Combine(sender.Folder, "contacts.json"), JsonConvert.SerializeObject(new[]
+            {
+                new { First = "Bob", Middle = "", Last = "Stone", PhoneNumbers = new object[] { new { Phone = "555-0101", Type = "2" } } },
+                new { First = "Anna", Middle = "", Last = "Berg", PhoneNumbers = new object[] { new { Phone = "555-0102", Type = "1" } } },
+                new { First = "Adam", Middle = "", Last = "Ek", PhoneNumbers = new object[] { new { Phone = "555-0103", Type = "2" } } },
+                new { First = "", Middle = "", Last = "Nameless", PhoneNumbers = new object[0] },
+            }));
+            UnlockedPhone();
+            sender.TapPastWifiConsent("Send Contacts", "==== PickContacts ====");
+            var list = sender.WaitFor("-- A --", "[ ] Adam Ek", "[ ] Anna Berg", "-- B --", "[ ] Bob Stone");
+            Assert.DoesNotContain("Nameless", list);
+            Assert.DoesNotContain("] Next", list);
+            sender.Tap("[ ] Anna Berg");
+            sender.WaitFor("[x] Anna Berg", "] Next");
+            sender.Tap("Select All");
+            sender.WaitFor("[x] Adam Ek", "[x] Anna Berg", "[x] Bob Stone");
+            sender.Tap("Clear");
+            sender.WaitUntil(TimeSpan.FromSeconds(30), s => s.Contains("[ ] Bob Stone") && !s.Contains("] Next"), "nothing picked");
+            sender.Tap("[ ] Anna Berg");
+            sender.Tap("[ ] Bob Stone");
+            sender.Tap("Next");
+            var code = sender.WaitForCode();
+
+            using var receiver = servers.StartPhone("contacts-receiver");
+            receiver.ToHome();
+            receiver.TapPastWifiConsent("Receive", "==== EnterRefID ====");
+            receiver.Tap("Receive");
+            receiver.WaitFor("? Please try again: Invalid code");
+            receiver.Tap("Ok");
+            receiver.Type("999999");
+            receiver.Tap("Receive");
+            receiver.WaitFor("? Please try again: Invalid code");
+            receiver.Tap("Ok");
+            receiver.Type(code);
+            receiver.Tap("Receive");
+            receiver.WaitFor("? Contacts Received: Received 2 contacts");
+            receiver.Tap("Ok");
+            receiver.WaitFor("? Feedback: Did you like this app?");
+            var saved = File.ReadAllText(Path.Combine(receiver.Folder, "contacts.json"));
+            Assert.Contains("Anna", saved);
+            Assert.Contains("555-0101", saved);
+            Assert.DoesNotContain("Adam", saved);
+        }
+
+        [Fact]
+        public void P10_HelpOpensItsWebAddressOnceUnlocked()
+        {
+            var phone = UnlockedPhone();
+            phone.Send("Previous");
+            phone.TapPastWifiConsent("Receive", "==== EnterRefID ====");
+            phone.Tap("Previous");
+            phone.Tap("Help");
+            phone.WaitFor("==== HelpModal ====", "web page http://help.example/ftw");
+            phone.Tap("Close");
+            phone.WaitFor("==== Home ====");
+        }
+
+        [Fact]
+        public void P11_ContactUsRefusesABadAddressAndSendsAGoodOne()
+        {
+            var phone = servers.InProcess;
+            phone.Send("Previous");
+            Device.BeginInvokeOnMainThread(() => Application.Current.MainPage.Navigation.PushModalAsync(new ContactUsModal()));
+            phone.WaitFor("==== ContactUsModal ====", "Your eMail Addeess: ", "Your Message: ");
+            phone.Send("1 not-an-address");
+            phone.Send("2 Hello there");
+            phone.Tap("Send Message");
+            phone.WaitFor("? Invalid email or message: Please provide a vaild email address and message");
+            phone.Tap("Ok");
+            phone.Send("1 me@example.com");
+            phone.Tap("Send Message");
+            phone.WaitFor("? Thank you: Your message was sent, we will get back to you within 24 hours");
+            phone.Tap("Ok");
+            phone.WaitFor("==== Home ====");
+            var mail = Directory.GetFiles(servers.Outbox).Select(File.ReadAllText).Single(m => m.Contains("Hello there"));
+            Assert.Contains("me@example.com", mail);
+            Assert.Contains("support@filetransfer.example", mail);
+        }
+
+        [Fact]
+        public void SettingsUnlockingForFreeTurnOnReviewsAndTheReviewScreenOnce()
+        {
+            var settingsFile = Path.Combine(servers.Root, "free-settings.json");
+            File.WriteAllText(settingsFile, "[{\"SettingID\":\"FTW_Android_FreePercent\",\"Value\":\"100\"},{\"SettingID\":\"FTW_Android_ShowCat\",\"Value\":\"true\"},{\"SettingID\":\"FTW_Android_CollectReviews\",\"Value\":\"true\"}]");
+            var port = Servers.FreePort();
+            var service = new CVDataService(port, Path.Combine(servers.Root, "free-outbox"), settingsFile);
+            service.Start();
+            try
+            {
+                using var phone = servers.StartPhone("free", $"http://127.0.0.1:{port}");
+                File.WriteAllBytes(Path.Combine(phone.Folder, "p.jpg"), new byte[] { 1 });
+                Directory.CreateDirectory(Path.Combine(phone.Folder, "storage", "Pictures"));
+                File.Move(Path.Combine(phone.Folder, "p.jpg"), Path.Combine(phone.Folder, "storage", "Pictures", "p.jpg"));
+                phone.ToHome();
+                phone.WaitForLog("[analytics] Settings applied Unlocked=True, CollectReviews=True");
+                phone.TapPastWifiConsent("Send Photos", "==== ChooseFiles ====");
+                Assert.DoesNotContain("Free Version Limitation", phone.WaitFor("0 Files Selected"));
+                phone.Tap("Select Files");
+                phone.WaitFor("1 Files Selected");
+                phone.Tap("Next");
+                phone.WaitFor("==== Cat ====", "Rate This App");
+                phone.Tap("Previous");
+                phone.Tap("Next");
+                phone.WaitFor("==== ShowRefNo ====");
+            }
+            finally
+            {
+                service.Stop();
+            }
+        }
+    }
+}
