@@ -19,3 +19,6 @@ export MONO_IOMAP=all
 runner="$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
 (cd tests/Desktop.Tests/bin/Debug/net48 &&
   timeout 600 xvfb-run -a mono "$runner" Desktop.Tests.dll -noshadow)
+# The phone tests start the data service stand-in and moto's S3 server (moto_server) themselves.
+command -v moto_server >/dev/null || { echo "moto_server (pip package moto[server]) is needed" >&2; exit 1; }
+timeout 1200 dotnet test tests/Phone.Tests -nologo
