@@ -17,7 +17,7 @@ namespace Phone.Tests
         public void P1_StartLoadsSettingsAndGoesFromWelcomeToHome()
         {
             using var phone = servers.StartPhone("start");
-            File.WriteAllText(Path.Combine(phone.Folder, "permissions.txt"), "files\ncontacts\n");
+            phone.PutFile("permissions.txt", System.Text.Encoding.UTF8.GetBytes("files\ncontacts\n"));
             phone.Start();
             phone.WaitFor("==== Welcome ====", "(busy)", "Contacts & File Transfer Wizard");
             phone.WaitFor("==== Home ====", "[1] Send Photos", "Unlock Unlimited");
@@ -45,11 +45,9 @@ namespace Phone.Tests
         public void P3_GalleryPicksKeepTheFreeLimitsAndAnEmptyPickIsRefused()
         {
             using var phone = servers.StartPhone("gallery");
-            var pictures = Path.Combine(phone.Folder, "storage", "Pictures");
-            Directory.CreateDirectory(pictures);
             for (int i = 0; i < 22; i++)
-                File.WriteAllBytes(Path.Combine(pictures, $"p{i:00}.jpg"), new byte[] { 1, 2, 3 });
-            using (var big = File.Create(Path.Combine(pictures, "big.jpg")))
+                phone.PutFile($"storage/Pictures/p{i:00}.jpg", new byte[] { 1, 2, 3 });
+            using (var big = File.OpenWrite(phone.PutFile("storage/Pictures/big.jpg", new byte[0])))
                 big.SetLength(10000001);
             phone.ToHome();
             phone.Tap("Send Photos");
@@ -70,11 +68,9 @@ namespace Phone.Tests
         public void P3_FilePickerBrowsesFoldersTogglesSelectsAllAndContinues()
         {
             using var phone = servers.StartPhone("picker");
-            var download = Path.Combine(phone.Folder, "storage", "Download");
-            Directory.CreateDirectory(download);
-            File.WriteAllText(Path.Combine(download, "a.txt"), "a");
-            File.WriteAllText(Path.Combine(download, "b.txt"), "bb");
-            File.WriteAllText(Path.Combine(download, ".hidden"), "h");
+            phone.PutFile("storage/Download/a.txt", new byte[] { 1 });
+            phone.PutFile("storage/Download/b.txt", new byte[] { 1, 2 });
+            phone.PutFile("storage/Download/.hidden", new byte[] { 3 });
             phone.ToHome();
             phone.Tap("Send Files");
             phone.Tap("Next");

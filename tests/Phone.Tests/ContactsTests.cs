@@ -128,9 +128,7 @@ namespace Phone.Tests
             try
             {
                 using var phone = servers.StartPhone("free", $"http://127.0.0.1:{port}");
-                File.WriteAllBytes(Path.Combine(phone.Folder, "p.jpg"), new byte[] { 1 });
-                Directory.CreateDirectory(Path.Combine(phone.Folder, "storage", "Pictures"));
-                File.Move(Path.Combine(phone.Folder, "p.jpg"), Path.Combine(phone.Folder, "storage", "Pictures", "p.jpg"));
+                phone.PutFile("storage/Pictures/p.jpg", new byte[] { 1 });
                 phone.ToHome();
                 phone.WaitForLog("[analytics] Settings applied Unlocked=True, CollectReviews=True");
                 phone.TapPastWifiConsent("Send Photos", "==== ChooseFiles ====");

@@ -144,6 +144,15 @@ namespace Phone.Tests
             }
         }
 
+        /// <summary>Puts a file into the phone folder, such as "storage/Pictures/a.jpg"; returns its full path.</summary>
+        public string PutFile(string relativePath, byte[] bytes)
+        {
+            var path = Path.Combine(Folder, relativePath);
+            Directory.CreateDirectory(Path.GetDirectoryName(path));
+            File.WriteAllBytes(path, bytes);
+            return path;
+        }
+
         /// <summary>Waits until the phone's log holds the text.</summary>
         public void WaitForLog(string text)
         {

@@ -16,15 +16,14 @@ namespace Phone.Tests
         {
             using var a = servers.StartPhone("A");
             using var b = servers.StartPhone("B");
-            var pictures = Path.Combine(a.Folder, "storage", "Pictures");
-            Directory.CreateDirectory(pictures);
             var random = new System.Random(5);
             foreach (var name in new[] { "one.jpg", "two.jpg" })
             {
                 var bytes = new byte[20000 + random.Next(5000)];
                 random.NextBytes(bytes);
-                File.WriteAllBytes(Path.Combine(pictures, name), bytes);
+                a.PutFile("storage/Pictures/" + name, bytes);
             }
+            var pictures = Path.Combine(a.Folder, "storage", "Pictures");
             a.ToHome();
             b.ToHome();
             a.Tap("Send Photos");
@@ -55,9 +54,7 @@ namespace Phone.Tests
         PhoneProcess UploadingPhone(string name)
         {
             var a = servers.StartPhone(name);
-            var pictures = Path.Combine(a.Folder, "storage", "Pictures");
-            Directory.CreateDirectory(pictures);
-            File.WriteAllBytes(Path.Combine(pictures, "only.jpg"), new byte[] { 1, 2, 3, 4 });
+            a.PutFile("storage/Pictures/only.jpg", new byte[] { 1, 2, 3, 4 });
             a.ToHome();
             a.TapPastWifiConsent("Send Photos", "==== ChooseFiles ====");
             a.Tap("Select Files");
