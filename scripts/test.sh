@@ -4,7 +4,7 @@ set -euo pipefail
 cd "$(dirname "$0")/.."
 export DEBIAN_FRONTEND=noninteractive
 need=(mono-runtime mono-devel libmono-system-windows-forms4.0-cil libmono-system-io-compression-filesystem4.0-cil
-      libmono-system-xml-linq4.0-cil xvfb xauth xdg-utils)
+      libmono-system-xml-linq4.0-cil libmono-cil-dev xvfb xauth xdg-utils xdotool curl)
 missing=()
 for p in "${need[@]}"; do dpkg -s "$p" >/dev/null 2>&1 || missing+=("$p"); done
 if [ ${#missing[@]} -gt 0 ]; then
