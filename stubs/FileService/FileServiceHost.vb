@@ -1,11 +1,6 @@
 ' Stand-in for the desktop client's host, the HTTP "fileservice": a small server on 127.0.0.1
 ' that answers what frmMain sends, with Basic authentication against one user.
 ' Usage: FileService.exe PORT USER PASSWORD DOWNLOAD_DIR UPLOAD_DIR
-Imports System.IO
-Imports System.IO.Compression
-Imports System.Net
-Imports System.Text
-Imports System.Threading
 
 Public Class FileServiceHost
     Private ReadOnly m_listener As New HttpListener()

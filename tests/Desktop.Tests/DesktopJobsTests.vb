@@ -1,8 +1,3 @@
-Imports System.IO
-Imports System.IO.Compression
-Imports System.Net
-Imports System.Reflection
-
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>Jobs D1-D9 of the desktop client, through frmMain and clsSettings against the fileservice stand-in.</summary>

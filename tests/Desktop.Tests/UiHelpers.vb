@@ -1,9 +1,3 @@
-Imports System.IO
-Imports System.Net
-Imports System.Net.Sockets
-Imports System.Reflection
-Imports System.Threading
-
 ''' <summary>Runs desktop client code on a UI thread and closes the message boxes it opens.</summary>
 Public Module UiHelpers
     ''' <summary>Runs action on a new STA thread; each message box it shows is closed and its caption and text returned.</summary>
