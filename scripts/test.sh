@@ -17,8 +17,18 @@ dotnet build tests/Desktop.Tests/Desktop.Tests.vbproj -nologo -v q
 dotnet build 002_FileTransferApp/FileTransferApp.csproj -nologo -v q
 export MONO_IOMAP=all
 runner="$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
+logs="$(mktemp -d)"
+status=0
 (cd tests/Desktop.Tests/bin/Debug/net48 &&
-  timeout 600 xvfb-run -a mono "$runner" Desktop.Tests.dll -noshadow)
+  timeout 600 xvfb-run -a mono "$runner" Desktop.Tests.dll -noshadow) | tee "$logs/desktop" || status=1
 # The phone tests start the data service stand-in and moto's S3 server (moto_server) themselves.
 command -v moto_server >/dev/null || { echo "moto_server (pip package moto[server]) is needed" >&2; exit 1; }
-timeout 1200 dotnet test tests/Phone.Tests -nologo
+timeout 1200 dotnet test tests/Phone.Tests -nologo | tee "$logs/phone" || status=1
+# One closing line for both runners.
+read -r dt df < <(grep -oE "Total: [0-9]+, Errors: [0-9]+, Failed: [0-9]+, Skipped: [0-9]+" "$logs/desktop" |
+  awk -F'[:,] *' '{print $2-$4-$6-$8, $4+$6}')
+read -r pf pp < <(grep -oE "Failed: +[0-9]+, Passed: +[0-9]+" "$logs/phone" | awk -F'[:,] *' '{print $2, $4}')
+failed=$(( ${df:-0} + ${pf:-0} ))
+[ "$status" -ne 0 ] && [ "$failed" -eq 0 ] && failed=1
+echo "$(( ${dt:-0} + ${pp:-0} )) passed, $failed failed"
+exit $status
