@@ -26,8 +26,8 @@ command -v moto_server >/dev/null || { echo "moto_server (pip package moto[serve
 timeout 1200 dotnet test tests/Phone.Tests -nologo | tee "$logs/phone" || status=1
 # One closing line for both runners.
 read -r dt df < <(grep -oE "Total: [0-9]+, Errors: [0-9]+, Failed: [0-9]+, Skipped: [0-9]+" "$logs/desktop" |
-  awk -F'[:,] *' '{print $2-$4-$6-$8, $4+$6}')
-read -r pf pp < <(grep -oE "Failed: +[0-9]+, Passed: +[0-9]+" "$logs/phone" | awk -F'[:,] *' '{print $2, $4}')
+  awk -F'[:,] *' '{print $2-$4-$6-$8, $4+$6}') || true
+read -r pf pp < <(grep -oE "Failed: +[0-9]+, Passed: +[0-9]+" "$logs/phone" | awk -F'[:,] *' '{print $2, $4}') || true
 failed=$(( ${df:-0} + ${pf:-0} ))
 [ "$status" -ne 0 ] && [ "$failed" -eq 0 ] && failed=1
 echo "$(( ${dt:-0} + ${pp:-0} )) passed, $failed failed"
