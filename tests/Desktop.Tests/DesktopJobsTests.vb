@@ -175,8 +175,19 @@ Public Class DesktopJobsTests
         End Using
     End Sub
 
+    Private Shared ReadOnly ProgramCopy As New Lazy(Of String)(
+        Function()
+            ' A copy of the built program, so that the settings it saves stay out of the build folder.
+            Dim built As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "..", "002_FileTransferApp", "src", "bin", "Debug", "net48"))
+            Dim copy As String = NewFolder()
+            For Each builtFile In Directory.GetFiles(built)
+                If Path.GetFileName(builtFile) <> "FileTransfer.Config" Then File.Copy(builtFile, Path.Combine(copy, Path.GetFileName(builtFile)))
+            Next
+            Return Path.Combine(copy, "FileTransferApp.exe")
+        End Function)
+
     Private Shared Function RunProgram(ParamArray args As String()) As String
-        Dim exe As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "..", "002_FileTransferApp", "src", "bin", "Debug", "net48", "FileTransferApp.exe"))
+        Dim exe As String = ProgramCopy.Value
         Dim info As New ProcessStartInfo("mono", """" & exe & """ " & String.Join(" ", args.Select(Function(a) """" & a & """"))) With {
             .UseShellExecute = False, .RedirectStandardOutput = True}
         Using program As Process = Process.Start(info)
@@ -194,6 +205,7 @@ Public Class DesktopJobsTests
             Dim output = RunProgram("-u", "bob", "-p", "secret", "-h", server.Url, "-b", "x", "-m", "Download", "-f", target)
             Assert.Contains("File downloaded: cli.txt", output)
             Assert.Equal("cli", File.ReadAllText(Path.Combine(server.Client, "cli.txt")))
+            Assert.Contains(server.Url, File.ReadAllText(Path.Combine(Path.GetDirectoryName(ProgramCopy.Value), "FileTransfer.Config")))
             output = RunProgram("-p", "wrong", "-m", "Download", "-f", target)
             Assert.Contains("Error -The remote server returned an error: (401) Unauthorized.", output)
             output = RunProgram("-p", "secret", "-m", "Download", "-f", target)
