@@ -97,7 +97,7 @@ namespace Phone
                 }
             }
             else if (content != null)
-                Walk(content, lines, "");
+                Walk(content, lines);
             var text = string.Join(Environment.NewLine, lines);
             if (text == last) return;
             last = text;
@@ -112,7 +112,7 @@ namespace Phone
             lines.Add($"[{items.Count}] {label}");
         }
 
-        void Walk(Element element, List<string> lines, string indent)
+        void Walk(Element element, List<string> lines)
         {
             if (element is VisualElement visual && !visual.IsVisible) return;
             switch (element)
@@ -133,7 +133,7 @@ namespace Phone
                     if (string.IsNullOrEmpty(label.Text)) return;
                     var tap = label.GestureRecognizers.OfType<TapGestureRecognizer>().FirstOrDefault();
                     if (tap != null) Add(lines, label.Text, _ => tap.Command?.Execute(tap.CommandParameter));
-                    else lines.Add(indent + label.Text);
+                    else lines.Add(label.Text);
                     return;
                 case ActivityIndicator indicator:
                     if (indicator.IsRunning) lines.Add("(busy)");
@@ -149,7 +149,7 @@ namespace Phone
                     return;
             }
             foreach (var child in ((IElementController)element).LogicalChildren.ToList())
-                Walk(child, lines, indent);
+                Walk(child, lines);
         }
 
         void WalkList(ListView list, List<string> lines)
