@@ -28,6 +28,9 @@ namespace Phone
         public string Documents => Path.Combine(Storage, "Documents");
         public string Cache => Path.Combine(Root, "cache");
 
+        /// <summary>Where files of the type are kept: photos and videos in the gallery, the rest in documents.</summary>
+        public string For(FileType fileType) => fileType == FileType.Videos ? Movies : fileType == FileType.Photos ? Pictures : Documents;
+
         public PhoneFolder(string root)
         {
             Root = Path.GetFullPath(root);
@@ -85,7 +88,7 @@ namespace Phone
         /// <summary>The gallery's photos or videos, as the phone's picker would offer them.</summary>
         public Task<List<File>> GetSelectedPhotos(FileType fileType)
         {
-            var dir = fileType == FileType.Videos ? folder.Movies : fileType == FileType.Photos ? folder.Pictures : folder.Documents;
+            var dir = folder.For(fileType);
             return Task.FromResult(new DirectoryInfo(dir).GetFiles().Where(Visible).OrderBy(f => f.Name)
                 .Select(f => new File { Path = f.FullName, Name = f.Name, Size = f.Length }).ToList());
         }
@@ -109,7 +112,7 @@ namespace Phone
 
         public void SavePhotoStream(Stream stream, FileType fileType, string name)
         {
-            var dir = fileType == FileType.Videos ? folder.Movies : fileType == FileType.Photos ? folder.Pictures : folder.Documents;
+            var dir = folder.For(fileType);
             using (var target = System.IO.File.Create(Path.Combine(dir, name)))
                 stream.CopyTo(target);
         }
