@@ -15,6 +15,7 @@ dotnet build 002_FileTransferApp/src/App.vbproj -nologo -v q
 dotnet build stubs/FileService/FileService.vbproj -nologo -v q
 dotnet build tests/Desktop.Tests/Desktop.Tests.vbproj -nologo -v q
 dotnet build 002_FileTransferApp/FileTransferApp.csproj -nologo -v q
+dotnet build 001_FileTransferAppDroid/FileTransferApp.Droid.csproj -nologo -v q
 export MONO_IOMAP=all
 runner="$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
 logs="$(mktemp -d)"

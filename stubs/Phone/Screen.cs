@@ -1,6 +1,6 @@
 // Part of the phone stand-in: a plain text screen. After each change it prints the current screen
 // (the top modal page, else the view inside the main page): labels, entries, buttons, list rows,
-// the busy sign and any open alert or prompt, each thing that can be used numbered. It reads lines:
+// the busy sign, notes and any open alert or prompt, each thing that can be used numbered. It reads lines:
 // a number taps, "N some text" types into entry N, the words of a button tap it, "q" quits.
 using System;
 using System.Collections;
@@ -33,6 +33,7 @@ namespace Phone
 
         readonly List<Prompt> prompts = new List<Prompt>();
         readonly List<Item> items = new List<Item>();
+        readonly List<string> notes = new List<string>();
         readonly HashSet<Page> shown = new HashSet<Page>();
         readonly TextWriter output;
         string last = "";
@@ -50,6 +51,9 @@ namespace Phone
         /// <summary>Shows a question over the screen until one of its options is chosen.</summary>
         public void Ask(string text, string[] options, Action<int> answer) =>
             prompts.Add(new Prompt { Text = text, Options = options, Answer = answer });
+
+        /// <summary>Shows a line of text (a snackbar) until the user's next command.</summary>
+        public void Note(string text) => notes.Add(text);
 
         Page TopPage
         {
@@ -86,6 +90,7 @@ namespace Phone
                 if (CVMainVM.Singleton?.Busy == true) lines.Add("(busy)");
             }
             lines.Insert(0, "==== " + (content?.GetType().Name ?? top.GetType().Name) + " ====");
+            lines.AddRange(notes.Select(n => "(note) " + n));
             if (prompts.Any())
             {
                 var prompt = prompts[0];
@@ -191,6 +196,7 @@ namespace Phone
         {
             line = line.Trim();
             if (line == "q") return false;
+            notes.Clear();
             var space = line.IndexOf(' ');
             var head = space < 0 ? line : line.Substring(0, space);
             if (int.TryParse(head, out var number) && number >= 1 && number <= items.Count)

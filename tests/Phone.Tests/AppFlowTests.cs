@@ -17,7 +17,8 @@ namespace Phone.Tests
         public void P1_StartLoadsSettingsAndGoesFromWelcomeToHome()
         {
             using var phone = servers.StartPhone("start");
-            phone.PutFile("permissions.txt", System.Text.Encoding.UTF8.GetBytes("files\ncontacts\n"));
+            phone.PutFile("permissions.txt", System.Text.Encoding.UTF8.GetBytes(string.Join("\n", "android.permission.READ_CONTACTS",
+                "android.permission.WRITE_CONTACTS", "android.permission.READ_EXTERNAL_STORAGE", "android.permission.WRITE_EXTERNAL_STORAGE")));
             phone.Start();
             phone.WaitFor("==== Welcome ====", "(busy)", "Contacts & File Transfer Wizard");
             phone.WaitFor("==== Home ====", "[1] Send Photos", "Unlock Unlimited");
@@ -34,6 +35,7 @@ namespace Phone.Tests
             phone.Tap("Deny");
             phone.WaitFor("Please allow this app to access your contacts", "[1] Next");
             phone.Tap("Next");
+            phone.WaitFor("(note) Contacts permission is needed to continue.", "? Allow the app to access your contacts?");
             phone.Tap("Allow");
             phone.WaitFor("Permissions", "Please allow this app to access your files");
             phone.Tap("Next");

@@ -3,6 +3,7 @@ using System.IO;
 using System.Linq;
 using FileTransferApp.Pages;
 using Newtonsoft.Json;
+using Newtonsoft.Json.Linq;
 using Plugin.InAppBilling;
 using Xamarin.Forms;
 using Xunit;
@@ -38,17 +39,26 @@ namespace Phone.Tests
         public void P7_P8_PickedContactsGoToAnotherPhoneByTheirCode()
         {
             var sender = servers.InProcess;
+            // The contacts provider's raw contacts: Cy's name parts hold one letter, so his display
+            // name is listed; Nora has no phone, so she is not.
+            object Raw(int id, string display, string given, string family, string phone = null, string type = null) => new
+            {
+                _id = id,
+                data = new object[] { new { _id = id * 10, mimetype = "vnd.android.cursor.item/name", display_name = display, data2 = given, data3 = family } }
+                    .Concat(phone == null ? new object[0] : new object[] { new { _id = id * 10 + 1, mimetype = "vnd.android.cursor.item/phone_v2", data1 = phone, data2 = type } })
+            };
             File.WriteAllText(Path.Combine(sender.Folder, "contacts.json"), JsonConvert.SerializeObject(new[]
             {
-                new { First = "Bob", Middle = "", Last = "Stone", PhoneNumbers = new object[] { new { Phone = "555-0101", Type = "2" } } },
-                new { First = "Anna", Middle = "", Last = "Berg", PhoneNumbers = new object[] { new { Phone = "555-0102", Type = "1" } } },
-                new { First = "Adam", Middle = "", Last = "Ek", PhoneNumbers = new object[] { new { Phone = "555-0103", Type = "2" } } },
-                new { First = "", Middle = "", Last = "Nameless", PhoneNumbers = new object[0] },
+                Raw(1, "Bob Stone", "Bob", "Stone", "555-0101", "2"),
+                Raw(2, "Anna Berg", "Anna", "Berg", "555-0102", "1"),
+                Raw(3, "Adam Ek", "Adam", "Ek", "555-0103", "2"),
+                Raw(4, "Cy Twombly", "C", null, "555-0104", "3"),
+                Raw(5, "Nora Nophone", "Nora", "Nophone"),
             }));
             UnlockedPhone();
             sender.TapPastWifiConsent("Send Contacts", "==== PickContacts ====");
-            var list = sender.WaitFor("-- A --", "[ ] Adam Ek", "[ ] Anna Berg", "-- B --", "[ ] Bob Stone");
-            Assert.DoesNotContain("Nameless", list);
+            var list = sender.WaitFor("-- A --", "[ ] Adam Ek", "[ ] Anna Berg", "-- B --", "[ ] Bob Stone", "-- C --", "[ ] Cy Twombly");
+            Assert.DoesNotContain("Nora", list);
             Assert.DoesNotContain("] Next", list);
             sender.Tap("[ ] Anna Berg");
             sender.WaitFor("[x] Anna Berg", "] Next");
@@ -76,10 +86,9 @@ namespace Phone.Tests
             receiver.WaitFor("? Contacts Received: Received 2 contacts");
             receiver.Tap("Ok");
             receiver.WaitFor("? Feedback: Did you like this app?");
-            var saved = File.ReadAllText(Path.Combine(receiver.Folder, "contacts.json"));
-            Assert.Contains("Anna", saved);
-            Assert.Contains("555-0101", saved);
-            Assert.DoesNotContain("Adam", saved);
+            var saved = JArray.Parse(File.ReadAllText(Path.Combine(receiver.Folder, "contacts.json"))).Select(raw => raw["data"]).ToList();
+            Assert.Equal(2, saved.Count);
+            Assert.Contains(saved, rows => (string)rows[0]["display_name"] == "Anna Berg" && (string)rows[1]["data1"] == "555-0102" && (string)rows[1]["data2"] == "1");
         }
 
         [Fact]

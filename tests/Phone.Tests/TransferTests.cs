@@ -43,18 +43,20 @@ namespace Phone.Tests
             b.WaitFor(System.TimeSpan.FromSeconds(90), "Successfully received 2 files");
             foreach (var name in new[] { "one.jpg", "two.jpg" })
                 Assert.Equal(File.ReadAllBytes(Path.Combine(pictures, name)), File.ReadAllBytes(Path.Combine(b.Folder, "storage", "Pictures", name)));
-            a.WaitForLog("[ads] interstitial requested");
-            b.WaitForLog("[ads] interstitial requested");
+            a.WaitForLog("[ads] Google interstitial shown");
+            b.WaitForLog("[ads] Google interstitial shown");
             a.Tap("Next");
             a.WaitFor("==== Home ====");
         }
 
         /// <summary>Phone A picks one photo and shows its reference number; the receiver's lookup
-        /// (as phone B's Receive makes it) pushes StartUpload to A.</summary>
-        PhoneProcess UploadingPhone(string name)
+        /// (as phone B's Receive makes it) pushes StartUpload to A. An installer given is the one the
+        /// phone names for the app.</summary>
+        PhoneProcess UploadingPhone(string name, string cvDataUrl = null, string installer = null)
         {
-            var a = servers.StartPhone(name);
+            var a = servers.StartPhone(name, cvDataUrl);
             a.PutFile("storage/Pictures/only.jpg", new byte[] { 1, 2, 3, 4 });
+            if (installer != null) a.PutFile("installer.txt", System.Text.Encoding.UTF8.GetBytes(installer));
             a.ToHome();
             a.TapPastWifiConsent("Send Photos", "==== ChooseFiles ====");
             a.Tap("Select Files");
@@ -62,9 +64,36 @@ namespace Phone.Tests
             a.Tap("Next");
             var code = a.WaitForCode();
             using var http = new System.Net.Http.HttpClient();
-            http.GetStringAsync($"{servers.CVDataUrl}/jobs/{code}?pushToken=receiver&deviceType=Android").Wait();
+            http.GetStringAsync($"{cvDataUrl ?? servers.CVDataUrl}/jobs/{code}?pushToken=receiver&deviceType=Android").Wait();
             a.WaitFor("==== UploadFiles ====");
             return a;
+        }
+
+        /// <summary>Facebook's interstitial when the settings ask for it; none, and the event that
+        /// says why, when the app store did not install the app.</summary>
+        [Fact]
+        public void P10_AdsAfterAnUploadFollowTheSettingsAndTheInstaller()
+        {
+            var settingsFile = Path.Combine(servers.Root, "fan-settings.json");
+            File.WriteAllText(settingsFile, "[{\"SettingID\":\"FTW_Android_ShowAds\",\"Value\":\"true\"},{\"SettingID\":\"FTW_Android_UseFAN\",\"Value\":\"true\"}]");
+            var port = Servers.FreePort();
+            var service = new CVDataService(port, Path.Combine(servers.Root, "fan-outbox"), settingsFile);
+            service.Start();
+            try
+            {
+                using var fan = UploadingPhone("fan", $"http://127.0.0.1:{port}");
+                using var sideLoaded = UploadingPhone("side-loaded", $"http://127.0.0.1:{port}", "com.example.sideloader");
+                fan.WaitFor(System.TimeSpan.FromSeconds(60), "Sending 1 files finished");
+                fan.WaitForLog("[ads] Facebook interstitial shown: FAN_INTERSTITIAL_PLACEMENT");
+                sideLoaded.WaitFor(System.TimeSpan.FromSeconds(60), "Sending 1 files finished");
+                sideLoaded.WaitForLog("[analytics] Ad Blocked by installerID");
+                Assert.DoesNotContain("Google interstitial", fan.LogText);
+                Assert.DoesNotContain("[ads]", sideLoaded.LogText);
+            }
+            finally
+            {
+                service.Stop();
+            }
         }
 
         [Fact]

@@ -1,5 +1,4 @@
 using System.IO;
-using Android.Webkit;
 using Java.IO;
 using Microsoft.AppCenter.Crashes;
 

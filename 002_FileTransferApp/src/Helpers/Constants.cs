@@ -36,6 +36,7 @@ namespace FileTransferApp.Helpers
         public static class Ads
         {
             public const string Facebook_Interstitial_Placement = "FAN_INTERSTITIAL_PLACEMENT";
+            public const string Google_Interstitial_AdUnit = "GOOGLE_INTERSTITIAL_AD_UNIT";
         }
     }
 }
