@@ -129,14 +129,10 @@ namespace Phone.Tests
         [Fact]
         public void SettingsUnlockingForFreeTurnOnReviewsAndTheReviewScreenOnce()
         {
-            var settingsFile = Path.Combine(servers.Root, "free-settings.json");
-            File.WriteAllText(settingsFile, "[{\"SettingID\":\"FTW_Android_FreePercent\",\"Value\":\"100\"},{\"SettingID\":\"FTW_Android_ShowCat\",\"Value\":\"true\"},{\"SettingID\":\"FTW_Android_CollectReviews\",\"Value\":\"true\"}]");
-            var port = Servers.FreePort();
-            var service = new CVDataService(port, Path.Combine(servers.Root, "free-outbox"), settingsFile);
-            service.Start();
+            var service = servers.ServiceWithSettings("free", "[{\"SettingID\":\"FTW_Android_FreePercent\",\"Value\":\"100\"},{\"SettingID\":\"FTW_Android_ShowCat\",\"Value\":\"true\"},{\"SettingID\":\"FTW_Android_CollectReviews\",\"Value\":\"true\"}]", out var url);
             try
             {
-                using var phone = servers.StartPhone("free", $"http://127.0.0.1:{port}");
+                using var phone = servers.StartPhone("free", url);
                 phone.PutFile("storage/Pictures/p.jpg", new byte[] { 1 });
                 phone.ToHome();
                 phone.WaitForLog("[analytics] Settings applied Unlocked=True, CollectReviews=True");

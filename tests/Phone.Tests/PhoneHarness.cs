@@ -72,6 +72,19 @@ namespace Phone.Tests
             s3.DeleteBucketAsync("tc2photos").Wait();
         }
 
+        /// <summary>Another data service stand-in on a free port, serving these settings (JSON); its
+        /// address comes back in url. Stop it when done.</summary>
+        public CVDataService ServiceWithSettings(string name, string settings, out string url)
+        {
+            var settingsFile = Path.Combine(Root, name + "-settings.json");
+            File.WriteAllText(settingsFile, settings);
+            var port = FreePort();
+            var service = new CVDataService(port, Path.Combine(Root, name + "-outbox"), settingsFile);
+            service.Start();
+            url = $"http://127.0.0.1:{port}";
+            return service;
+        }
+
         public PhoneProcess StartPhone(string name, string cvDataUrl = null) => new PhoneProcess(Path.Combine(Root, name + "-" + Guid.NewGuid().ToString("N")), this, cvDataUrl);
 
         InProcessPhone inProcess;

@@ -74,15 +74,11 @@ namespace Phone.Tests
         [Fact]
         public void P10_AdsAfterAnUploadFollowTheSettingsAndTheInstaller()
         {
-            var settingsFile = Path.Combine(servers.Root, "fan-settings.json");
-            File.WriteAllText(settingsFile, "[{\"SettingID\":\"FTW_Android_ShowAds\",\"Value\":\"true\"},{\"SettingID\":\"FTW_Android_UseFAN\",\"Value\":\"true\"}]");
-            var port = Servers.FreePort();
-            var service = new CVDataService(port, Path.Combine(servers.Root, "fan-outbox"), settingsFile);
-            service.Start();
+            var service = servers.ServiceWithSettings("fan", "[{\"SettingID\":\"FTW_Android_ShowAds\",\"Value\":\"true\"},{\"SettingID\":\"FTW_Android_UseFAN\",\"Value\":\"true\"}]", out var url);
             try
             {
-                using var fan = UploadingPhone("fan", $"http://127.0.0.1:{port}");
-                using var sideLoaded = UploadingPhone("side-loaded", $"http://127.0.0.1:{port}", "com.example.sideloader");
+                using var fan = UploadingPhone("fan", url);
+                using var sideLoaded = UploadingPhone("side-loaded", url, "com.example.sideloader");
                 fan.WaitFor(System.TimeSpan.FromSeconds(60), "Sending 1 files finished");
                 fan.WaitForLog("[ads] Facebook interstitial shown: FAN_INTERSTITIAL_PLACEMENT");
                 sideLoaded.WaitFor(System.TimeSpan.FromSeconds(60), "Sending 1 files finished");
