@@ -151,7 +151,8 @@ namespace Android.Content.PM
         {
             void Answer() => App.ActivityThread.Device.Post(() => activity.OnRequestPermissionsResult(requestCode, permissions,
                 permissions.Select(p => IsGranted(p) ? Permission.Granted : Permission.Denied).ToArray()));
-            var asked = permissions.Where(p => App.ActivityThread.DeclaredPermissions.Contains(p) && !IsGranted(p)).ToList();
+            var declared = App.ActivityThread.DeclaredPermissions;
+            var asked = permissions.Where(p => declared.Contains(p) && !IsGranted(p)).ToList();
             if (!asked.Any())
             {
                 Answer();
