@@ -25,15 +25,15 @@ Public Class IsoStoreSettings
             m_strFile = IO.Path.Combine(AppData, File)
 
             ' A file at the old location is moved only once. It is copied only when no file exists
-            ' at the new path, so the current settings win, and copy errors are ignored. The old
-            ' file is deleted in either case.
+            ' at the new path, so the current settings win. The old file is then deleted; when the
+            ' copy fails, it is kept for the next start.
             If System.IO.File.Exists(OldAppDatapath) Then
                 Try
                     If Not System.IO.File.Exists(m_strFile) Then System.IO.File.Copy(OldAppDatapath, m_strFile)
+                    System.IO.File.Delete(OldAppDatapath)
                 Catch ex As Exception
 
                 End Try
-                System.IO.File.Delete(OldAppDatapath)
 
             End If
             ' FileMode.Open throws FileNotFoundException when there is no file yet. The handler

@@ -2,8 +2,8 @@ Imports System.IO
 
 Namespace FileTransferApp
 ''' <summary>
-''' Writes timestamped lines to DebugLog.txt in the program folder. Past 10,000,000 bytes the log is
-''' rolled over to DebugLogOld.txt.
+''' Writes timestamped lines to DebugLog.txt in the program folder or a subfolder of it. Past
+''' 10,000,000 bytes the log is rolled over to DebugLogOld.txt in its folder.
 ''' </summary>
 Public Class clsTraceLog
 
@@ -57,8 +57,8 @@ Public Class clsTraceLog
             If fileI.Length > 10000000 Then
                 ' File.Delete does not throw when the old copy is missing, so the first rollover
                 ' works.
-                System.IO.File.Delete(AppDataPath() & debugFile & "Old" & debugExtension)
-                System.IO.File.Copy(AppDataPath() & debugFile & debugExtension, AppDataPath() & debugFile & "Old" & debugExtension)
+                System.IO.File.Delete(AppDataPath() & pt & debugFile & "Old" & debugExtension)
+                System.IO.File.Copy(fileI.FullName, AppDataPath() & pt & debugFile & "Old" & debugExtension)
                 fileI.Delete()
                 fileI = New FileInfo(AppDataPath() & debugFile & debugExtension)
             End If

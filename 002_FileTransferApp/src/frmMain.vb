@@ -151,20 +151,24 @@ Public Class frmMain
         BasicAuth = cbBasic.Checked
     End Sub
     ''' <summary>
-    ''' Encodes the string using UTF8
+    ''' Encrypts the string for the current user (DPAPI) and encodes the result as Base64
     ''' </summary>
     ''' <param name="s"></param>
     ''' <returns></returns>
     Private Function encrypt(s As String) As String
-        Return Convert.ToBase64String(System.Text.Encoding.UTF8.GetBytes(s))
+        Return Convert.ToBase64String(System.Security.Cryptography.ProtectedData.Protect(System.Text.Encoding.UTF8.GetBytes(s), Nothing, System.Security.Cryptography.DataProtectionScope.CurrentUser))
     End Function
     ''' <summary>
-    ''' Decodes the string using UTF8
+    ''' Decrypts a string that encrypt made; a value saved before as plain Base64 is decoded as it was
     ''' </summary>
     ''' <param name="s"></param>
     ''' <returns></returns>
     Private Function decrypt(s As String) As String
-        Return Encoding.UTF8.GetString(Convert.FromBase64String(s))
+        Try
+            Return Encoding.UTF8.GetString(System.Security.Cryptography.ProtectedData.Unprotect(Convert.FromBase64String(s), Nothing, System.Security.Cryptography.DataProtectionScope.CurrentUser))
+        Catch ex As System.Security.Cryptography.CryptographicException
+            Return Encoding.UTF8.GetString(Convert.FromBase64String(s))
+        End Try
     End Function
     ''' <summary>
     ''' Opens the browse folder dialog and sets variables plus saves setting
@@ -285,7 +289,9 @@ Public Class frmMain
                     End If
                     Dim data() As Byte = File.ReadAllBytes(System.IO.Path.Combine(dirname, shortfile))
                     request.ContentLength = data.Length
-                    request.GetRequestStream.Write(data, 0, data.Length)
+                    Using requestStream As Stream = request.GetRequestStream()
+                        requestStream.Write(data, 0, data.Length)
+                    End Using
                     Dim ret As Integer = HandleResponse(request, method, fromForm)
 
                     'Move from standard folder to "Sent"-folder
@@ -357,13 +363,11 @@ Public Class frmMain
 
                     If DwnSingleFile Then
                         Dim fullfilename As String = IO.Path.GetFileName(response.Headers("Content-Disposition").Split("=")(1).Replace(";", ""))
-                        Dim receiveStream As Stream = response.GetResponseStream()
                         Dim fullpath As String = IO.Path.Combine(destination, fullfilename)
                         If IO.File.Exists(fullpath) Then IO.File.Delete(fullpath)
-                        Dim fs As New FileStream(fullpath, FileMode.Create)
-                        receiveStream.CopyTo(fs)
-                        receiveStream.Close()
-                        fs.Close()
+                        Using receiveStream As Stream = response.GetResponseStream(), fs As New FileStream(fullpath, FileMode.Create)
+                            receiveStream.CopyTo(fs)
+                        End Using
                         If fromform Then
                             MessageBox.Show("File downloaded: " & fullfilename, "Complete!")
                         Else
@@ -371,16 +375,22 @@ Public Class frmMain
                         End If
                     Else
                         Dim zipfilename As String = IO.Path.GetFileName(response.Headers("Content-Disposition").Split("=")(1).Replace(";", ""))
-                        Dim receiveStream As Stream = response.GetResponseStream()
                         Dim fullpath As String = IO.Path.Combine(destination, zipfilename)
                         If IO.File.Exists(fullpath) Then IO.File.Delete(fullpath)
-                        Dim fs As New FileStream(fullpath, FileMode.Create)
-                        receiveStream.CopyTo(fs)
-                        receiveStream.Close()
-                        fs.Close()
+                        Using receiveStream As Stream = response.GetResponseStream(), fs As New FileStream(fullpath, FileMode.Create)
+                            receiveStream.CopyTo(fs)
+                        End Using
 
                         If m_unzip Then
-                            IO.Compression.ZipFile.ExtractToDirectory(System.IO.Path.Combine(destination, zipfilename), destination)
+                            ' Files already in the destination, from an earlier unzip, are replaced.
+                            Using archive As IO.Compression.ZipArchive = IO.Compression.ZipFile.OpenRead(System.IO.Path.Combine(destination, zipfilename))
+                                For Each entry As IO.Compression.ZipArchiveEntry In archive.Entries
+                                    Dim target As String = IO.Path.GetFullPath(IO.Path.Combine(destination, entry.FullName))
+                                    If Not target.StartsWith(IO.Path.GetFullPath(destination)) Then Throw New IOException("Extracting " & entry.FullName & " would put it outside the destination")
+                                    Directory.CreateDirectory(IO.Path.GetDirectoryName(target))
+                                    If entry.Name <> "" Then IO.Compression.ZipFileExtensions.ExtractToFile(entry, target, True)
+                                Next
+                            End Using
                         End If
                         If fromform Then
                             MessageBox.Show("Zip downloaded: " & zipfilename, "Complete!")

@@ -32,7 +32,7 @@ Public Class DesktopJobsTests
     End Sub
 
     <Fact>
-    Public Sub D2_SaveStoresLoginWithPasswordInBase64()
+    Public Sub D2_SaveStoresLoginWithThePasswordEncrypted()
         Using server As New ServerFixture()
             server.Settings()
             RunClosingMessageBoxes(Sub()
@@ -48,7 +48,7 @@ Public Class DesktopJobsTests
             Dim stored = clsSettings.ForcedInstance()
             Assert.Equal("http://127.0.0.1:1", stored.Host)
             Assert.Equal("alice", stored.Username)
-            Assert.Equal(Convert.ToBase64String(Text.Encoding.UTF8.GetBytes("pa:ss")), stored.Password)
+            Assert.NotEqual(Convert.ToBase64String(Text.Encoding.UTF8.GetBytes("pa:ss")), stored.Password)
             Assert.False(stored.BasicAuth)
             RunClosingMessageBoxes(Sub()
                                        Using frm As New frmMain()
@@ -93,6 +93,17 @@ Public Class DesktopJobsTests
             Assert.Equal({"Complete!: Zip downloaded: files.zip"}, messages)
             Assert.True(File.Exists(Path.Combine(server.Client, "files.zip")))
             Assert.Equal("1", File.ReadAllText(Path.Combine(server.Client, "one.txt")))
+            ' A second download and unzip replaces the files of the first.
+            File.WriteAllText(Path.Combine(server.Waiting, "one.txt"), "1 again")
+            messages = RunClosingMessageBoxes(Sub()
+                                                  Using frm As New frmMain()
+                                                      frm.Show()
+                                                      Find(Of CheckBox)(frm, "cbUnzip").Checked = True
+                                                      Find(Of Button)(frm, "btnDownload").PerformClick()
+                                                  End Using
+                                              End Sub)
+            Assert.Equal({"Complete!: Zip downloaded: files.zip"}, messages)
+            Assert.Equal("1 again", File.ReadAllText(Path.Combine(server.Client, "one.txt")))
             Assert.Equal("2", File.ReadAllText(Path.Combine(server.Client, "two.txt")))
         End Using
     End Sub
@@ -202,7 +213,7 @@ Public Class DesktopJobsTests
         Using server As New ServerFixture()
             File.WriteAllText(Path.Combine(server.Waiting, "cli.txt"), "cli")
             Dim target As String = Path.Combine(server.Client, "any")
-            Dim output = RunProgram("-u", "bob", "-p", "secret", "-h", server.Url, "-b", "x", "-m", "Download", "-f", target)
+            Dim output = RunProgram("-b", "-u", "bob", "-p", "secret", "-h", server.Url, "-m", "Download", "-f", target)
             Assert.Contains("File downloaded: cli.txt", output)
             Assert.Equal("cli", File.ReadAllText(Path.Combine(server.Client, "cli.txt")))
             Assert.Contains(server.Url, File.ReadAllText(Path.Combine(Path.GetDirectoryName(ProgramCopy.Value), "FileTransfer.Config")))
@@ -299,5 +310,17 @@ Public Class DesktopJobsTests
         File.WriteAllText(oldFile, "<settings><Host value=""older"" /></settings>")
         Assert.Equal("old", New IsoStoreSettings("Moved.Config").ReadSetting("Host"))
         Assert.False(File.Exists(oldFile))
+    End Sub
+
+    <Fact>
+    Public Sub D9_ALogInASubfolderRollsOverBesideItself()
+        ' The folder is joined straight onto the program folder, which the test runner gives without a closing separator.
+        Dim folder As String = clsTraceLog.AppDataPath() & "/sub"
+        Directory.CreateDirectory(folder)
+        File.Delete(Path.Combine(folder, "DebugLogOld.txt"))
+        File.WriteAllText(Path.Combine(folder, "DebugLog.txt"), New String("x"c, 10000001))
+        clsTraceLog.LogError("last entry", "stack", "/sub/")
+        Assert.Contains("last entry", File.ReadAllText(Path.Combine(folder, "DebugLogOld.txt")))
+        Assert.False(File.Exists(Path.Combine(folder, "DebugLog.txt")))
     End Sub
 End Class

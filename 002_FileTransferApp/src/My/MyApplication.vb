@@ -14,9 +14,9 @@ Namespace My
                 Dim filePath As String = ""
                 Dim frm As New frmMain()
                 Dim args As String() = Environment.GetCommandLineArgs()
-                ' Each switch consumes the next argument by advancing i. A switch with nothing
-                ' after it throws on args(i), and the inner Try swallows that. Switch names match
-                ' case-insensitively, and index 0 is the executable path.
+                ' Each switch but -b and -z consumes the next argument by advancing i. A switch with
+                ' nothing after it throws on args(i), and the inner Try swallows that. Switch names
+                ' match case-insensitively, and index 0 is the executable path.
                 For i As Integer = 0 To args.Length - 1
                     Try
                         If args(i).ToUpper() = "-u".ToUpper() Then
@@ -43,12 +43,9 @@ Namespace My
                             i = i + 1
                             frm.Dir = args(i)
                         ElseIf args(i).ToUpper() = "-b".ToUpper() Then
-                            i = i + 1
-                            ' -b and -z take no value but still skip the following argument, so
-                            ' something must follow them.
+                            ' -b and -z take no value, so the next argument is read as a switch.
                             frm.BasicAuth = True
                         ElseIf args(i).ToUpper() = "-z".ToUpper() Then
-                            i = i + 1
                             frm.Unzip = True
                         End If
                     Catch ex As Exception
