@@ -64,6 +64,12 @@ namespace Phone.Tests
             phone.WaitFor("? Free Version Limitation: 3 files were excluded, unlock full version to lift all limitations");
             phone.Tap("Ok");
             phone.WaitFor("20 Files Selected");
+            // A pick that fails, here for want of the gallery folder, leaves the app no longer busy.
+            Directory.Delete(Path.Combine(phone.Folder, "storage", "Pictures"), true);
+            phone.Tap("Select Files");
+            phone.WaitForLog("DirectoryNotFoundException");
+            System.Threading.Thread.Sleep(1000);
+            Assert.DoesNotContain("(busy)", phone.Screen);
         }
 
         [Fact]
@@ -93,6 +99,12 @@ namespace Phone.Tests
             phone.WaitUntil(TimeSpan.FromSeconds(30), s => s.Contains("<folder> Download") && !s.Contains("<folder> .."), "the storage root");
             phone.Tap("Continue");
             phone.WaitFor("==== ChooseFiles ====", "2 Files Selected");
+            // Without the storage permission the picker says so and closes.
+            File.WriteAllText(Path.Combine(phone.Folder, "permissions.txt"), "android.permission.READ_CONTACTS\nandroid.permission.WRITE_CONTACTS\n");
+            phone.Tap("Select Files");
+            phone.WaitFor("? Permission Needed: You have not granted the app permission");
+            phone.Tap("Ok");
+            phone.WaitFor("==== ChooseFiles ====", "0 Files Selected");
         }
 
         [Fact]

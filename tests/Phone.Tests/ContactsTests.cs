@@ -116,13 +116,19 @@ namespace Phone.Tests
             phone.Tap("Send Message");
             phone.WaitFor("? Invalid email or message: Please provide a vaild email address and message");
             phone.Tap("Ok");
-            phone.Send("1 me@example.com");
+            phone.Send("1 me@example.info");
+            // With the data service out of reach the message is not sent, and the user is told so.
+            Environment.SetEnvironmentVariable("CVDATA_URL", "http://127.0.0.1:" + Servers.FreePort());
+            phone.Tap("Send Message");
+            phone.WaitFor("? Error: Your message could not be sent, please try again later");
+            Environment.SetEnvironmentVariable("CVDATA_URL", servers.CVDataUrl);
+            phone.Tap("Ok");
             phone.Tap("Send Message");
             phone.WaitFor("? Thank you: Your message was sent, we will get back to you within 24 hours");
             phone.Tap("Ok");
             phone.WaitFor("==== Home ====");
             var mail = Directory.GetFiles(servers.Outbox).Select(File.ReadAllText).Single(m => m.Contains("Hello there"));
-            Assert.Contains("me@example.com", mail);
+            Assert.Contains("me@example.info", mail);
             Assert.Contains("support@filetransfer.example", mail);
         }
 

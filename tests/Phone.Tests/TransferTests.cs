@@ -49,6 +49,74 @@ namespace Phone.Tests
             a.WaitFor("==== Home ====");
         }
 
+        /// <summary>Two files of one name from two folders both arrive; a second transfer in the same
+        /// session ends once on each phone; an ad timer that Previous starts on the code screen runs
+        /// once. Both phones are side-loaded, so each ad the app asks for logs that it is blocked.</summary>
+        [Fact]
+        public void P5_P6_SameNamedFilesArriveApartAndASecondTransferEndsOnce()
+        {
+            using var a = servers.StartPhone("A2");
+            using var b = servers.StartPhone("B2");
+            a.PutFile("storage/Download/a/x.txt", System.Text.Encoding.UTF8.GetBytes("first"));
+            a.PutFile("storage/Download/b/x.txt", System.Text.Encoding.UTF8.GetBytes("second"));
+            a.PutFile("storage/Pictures/p.jpg", new byte[] { 1, 2, 3 });
+            foreach (var phone in new[] { a, b })
+            {
+                phone.PutFile("installer.txt", System.Text.Encoding.UTF8.GetBytes("com.example.sideloader"));
+                phone.ToHome();
+            }
+            a.TapPastWifiConsent("Send Files", "==== ChooseFiles ====");
+            a.Tap("Select Files");
+            foreach (var folder in new[] { "a", "b" })
+            {
+                a.Tap("<folder> Download");
+                a.Tap("<folder> " + folder);
+                a.Tap("<unchecked> <file> x.txt");
+                a.Tap("<folder> ..");
+                a.Tap("<folder> ..");
+            }
+            a.WaitFor("2 Selected");
+            a.Tap("Continue");
+            a.WaitFor("2 Files Selected");
+            a.Tap("Next");
+            var code = a.WaitForCode();
+            b.TapPastWifiConsent("Receive", "==== EnterRefID ====");
+            b.Tap("Previous");
+            var sincePrevious = System.Diagnostics.Stopwatch.StartNew();
+            b.Tap("Receive");
+            b.Type(code);
+            b.Tap("Receive");
+            a.WaitFor(System.TimeSpan.FromSeconds(90), "Sending 2 files finished");
+            b.WaitFor(System.TimeSpan.FromSeconds(90), "Successfully received 2 files");
+            Assert.Equal("first", File.ReadAllText(Path.Combine(b.Folder, "storage", "Documents", "x.txt")));
+            Assert.Equal("second", File.ReadAllText(Path.Combine(b.Folder, "storage", "Documents", "x-1.txt")));
+
+            a.Tap("Next");
+            a.TapPastWifiConsent("Send Photos", "==== ChooseFiles ====");
+            a.Tap("Select Files");
+            a.WaitFor("1 Files Selected");
+            a.Tap("Next");
+            code = a.WaitForCode();
+            b.Tap("Next");
+            b.Tap("Receive");
+            b.Type(code);
+            b.Tap("Receive");
+            a.WaitFor(System.TimeSpan.FromSeconds(90), "Sending 1 files finished");
+            b.WaitFor(System.TimeSpan.FromSeconds(90), "Successfully received 1 files");
+            var left = System.TimeSpan.FromSeconds(65) - sincePrevious.Elapsed;
+            if (left > System.TimeSpan.Zero) System.Threading.Thread.Sleep(left);
+            int Ads(PhoneDriver phone) => phone.LogText.Split("Ad Blocked by installerID").Length - 1;
+            Assert.Equal(2, Ads(a));
+            Assert.Equal(3, Ads(b));
+            Assert.Contains("Successfully received 1 files", b.Screen);
+        }
+
+        [Fact]
+        public void P5_JobFoldersStartWithTheTwentyFourHourTime()
+        {
+            Assert.Equal("202612161530", FileTransferApp.Helpers.Extensions.DateTimeExt.GetDTTM(new System.DateTime(2026, 12, 16, 15, 30, 0)));
+        }
+
         /// <summary>Phone A picks one photo and shows its reference number; the receiver's lookup
         /// (as phone B's Receive makes it) pushes StartUpload to A. An installer given is the one the
         /// phone names for the app.</summary>

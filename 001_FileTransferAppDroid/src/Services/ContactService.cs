@@ -27,10 +27,11 @@ namespace FileTransferApp.Droid.Services
     {
         /// <summary>
         /// Returns only contacts whose has_phone_number is "1". A row that throws is reported and
-        /// skipped. Any other failure returns an empty list.
+        /// skipped. Any other failure returns an empty list. The contacts cursor is closed either way.
         /// </summary>
         public List<Contact> GetPlatformContacts()
         {
+            ICursor cursor = null;
             try
             {
                 // Both helpers return null on failure. Every phone-bearing row then throws inside
@@ -50,7 +51,7 @@ namespace FileTransferApp.Droid.Services
                 // LoadInBackground is called directly, so the query runs on the caller's thread.
                 var loader = new CursorLoader(activity, uri, projection, null, null, null);
 
-                var cursor = (ICursor)loader.LoadInBackground();
+                cursor = (ICursor)loader.LoadInBackground();
 
                 var contacts = new List<Contact>();
 
@@ -112,6 +113,10 @@ namespace FileTransferApp.Droid.Services
             {
                 Crashes.TrackError(e);
                 return new List<Contact>();
+            }
+            finally
+            {
+                cursor?.Close();
             }
         }
      

@@ -188,7 +188,8 @@ namespace FileTransferApp.Pages
             else
             {
                 Helpers.Utils.Utilities.ShowMessageAsync("You have not granted the app permission", "Permission Needed", "Ok");
-                Close(null);
+                // On the first listing the page is not pushed yet, so it closes once it appears.
+                if (CurDirFiles == null) Appearing += (s, e) => Close(null); else Close(null);
             }
         }
     }

@@ -59,7 +59,11 @@ namespace FileTransferApp.Pages
                     ToDisplayName = "Support Admin"
                 };
 
-                CVDataClient.SendEmailAsync(emailData);
+                if (await CVDataClient.SendEmailAsync(emailData) == null)
+                {
+                    await Utilities.ShowMessageAsync("Your message could not be sent, please try again later", "Error", "Ok");
+                    return;
+                }
                 await Utilities.ShowMessageAsync("Your message was sent, we will get back to you within 24 hours", "Thank you", "Ok");
 
                 await Navigation.PopModalAsync();

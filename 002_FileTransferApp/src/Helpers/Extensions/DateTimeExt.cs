@@ -9,7 +9,7 @@ namespace FileTransferApp.Helpers.Extensions
         {
             try
             {
-                return dt.ToString("yyyyMMddhhmm");
+                return dt.ToString("yyyyMMddHHmm");
             }
             catch
             {

@@ -53,7 +53,7 @@ namespace FileTransferApp.Helpers.Extensions
         {
 
             if (string.IsNullOrEmpty(emailStr)) return false;
-            var re = new Regex("^([\\w\\.\\-]+)@([\\w\\-]+)((\\.(\\w){2,3})+)$");
+            var re = new Regex("^([\\w\\.\\-]+)@([\\w\\-]+)((\\.(\\w){2,})+)$");
             return re.Match(emailStr).Success;
 
         }

@@ -52,8 +52,8 @@ namespace FileTransferApp.Helpers.Utils
         public static int RemainingFiles;
         private static bool _Halt;
         /// <summary>
-        /// Counts 10-second receive ticks in which the listing did not shrink below lastCount. Once
-        /// it passes 180 (about 1800 s), the receive is abandoned.
+        /// Counts 10-second receive ticks in which the listing did not grow past lastCount. Once it
+        /// passes 180 (about 1800 s), the receive is abandoned.
         /// </summary>
         static int noFileCounter = 0;
         static int lastCount = 0;
@@ -78,8 +78,16 @@ namespace FileTransferApp.Helpers.Utils
                 };
 
                 var res = await s3Client.ListObjectsAsync(request);
+                var objects = res.S3Objects;
+                // A listing comes in pages of up to 1000 objects; the next page starts after the last key.
+                while (res.IsTruncated)
+                {
+                    request.Marker = res.NextMarker ?? objects.Last().Key;
+                    res = await s3Client.ListObjectsAsync(request);
+                    objects.AddRange(res.S3Objects);
+                }
 
-                return res?.S3Objects;
+                return objects;
             }
         }
 
@@ -217,6 +225,8 @@ namespace FileTransferApp.Helpers.Utils
             }
 
             var job = StaticVM.CurrentJob;
+            // The server path that ShowRefNoVM gave the file; files sharing a name get different ones.
+            string KeyOf(string path) => job.Files.First(f => f.DeviceFullPath == path).ServerFulldPath;
 
 
 
@@ -227,7 +237,7 @@ namespace FileTransferApp.Helpers.Utils
 
             // Files already holding a task (running or finished) are skipped. The number taken
             // fills the free slots: with a maximum of 3 and 1 in flight, 2 start.
-            var toProcess = StaticVM.Files.Where(x => !Tasks.Any(y => y.Key == job.Folder + "/" + Path.GetFileName(x.File.Path)))
+            var toProcess = StaticVM.Files.Where(x => !Tasks.Any(y => y.Key == KeyOf(x.File.Path)))
                 .Take(Constants.MaxActiveTransferTasks - NoOfFilesToTransfer)
                 .Select(p =>
                 {
@@ -247,7 +257,7 @@ namespace FileTransferApp.Helpers.Utils
                                 var req = new TransferUtilityUploadRequest
                                 {
                                     FilePath = p.File.Path,
-                                    Key = job.Folder + "/" + Path.GetFileName(p.File.Path),
+                                    Key = KeyOf(p.File.Path),
                                     BucketName = Constants.BucketName,
                                     CannedACL = S3CannedACL.Private
                                 };
@@ -271,7 +281,7 @@ namespace FileTransferApp.Helpers.Utils
                             Utilities.Log("Exception in task: " + ex.ToString());
                             // Setting Done to null makes the next pass remove this entry and retry
                             // the file.
-                            var failedTask = Tasks.FirstOrDefault(x => x.Key == job.Folder + "/" + Path.GetFileName(p.File.Path));
+                            var failedTask = Tasks.FirstOrDefault(x => x.Key == KeyOf(p.File.Path));
                             Utilities.Log("File " + Path.GetFileName(p.File.Path) + " failed need to requeue");
                             if (failedTask != null)
                                 failedTask.Done = null;
@@ -285,7 +295,7 @@ namespace FileTransferApp.Helpers.Utils
                     {
                         worker = task,
                         Done = false,
-                        Key = job.Folder + "/" + Path.GetFileName(p.File.Path)
+                        Key = KeyOf(p.File.Path)
                     };
 
                 }).ToList();
@@ -354,9 +364,9 @@ namespace FileTransferApp.Helpers.Utils
                 probList.ForEach(x =>
                 {
                     // The progress key must match the path the download writes to. On iOS this is
-                    // the app's local data folder. Elsewhere it is DestinationPath plus the file
-                    // name, with no separator added.
-                    var filename = Device.RuntimePlatform == "iOS" ? Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData), x.File.ServerFulldPath.GetLastPathItem()) : DestinationPath + x.File.DeviceFullPath.GetLastPathItem();
+                    // the app's local data folder. Elsewhere it is DestinationPath plus the server
+                    // file name, with no separator added.
+                    var filename = Device.RuntimePlatform == "iOS" ? Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData), x.File.ServerFulldPath.GetLastPathItem()) : DestinationPath + x.File.ServerFulldPath.GetLastPathItem();
                     ProgressDictionary.Add(filename, x);
                     TotalBytesToProcess = TotalBytesToProcess + x.Size;
                 });
@@ -432,9 +442,9 @@ namespace FileTransferApp.Helpers.Utils
                 //get all obejects under the job folder
                 var response = await GetFilesListAsync(StaticVM.CurrentJob.Folder);
 
-                // The counter is reset only when the listing shrinks. A growing or unchanged
-                // listing both count toward the timeout.
-                if (response.Count >= lastCount)
+                // The counter is reset only when the listing grows, while the sender still uploads.
+                // An unchanged listing counts toward the timeout.
+                if (response.Count <= lastCount)
                 {
                     noFileCounter++;
                     if (noFileCounter > 180)
@@ -454,6 +464,11 @@ namespace FileTransferApp.Helpers.Utils
                     noFileCounter = 0;
                     lastCount = response.Count;
                 }
+
+                // In optimized mode a file already on the phone is not received again and counts as done.
+                if (Constants.OptimizedMode)
+                    response.Where(x => !Tasks.Any(y => y.Key == x.Key) && File.Exists(DestinationPath + x.Key.GetLastPathItem())).ToList()
+                        .ForEach(x => Tasks.Add(new WorkerTask() { Done = true, Key = x.Key }));
 
                 //get list of objects to be processed according to a couple of rules
                 var newTasks = response.Where(x => !Tasks.Any(y => y.Key == x.Key))

@@ -85,61 +85,68 @@ namespace FileTransferApp.ViewModels.ViewPages
         public IAsyncCommand<Button> SelectFilesCMD => new AsyncCommand<Button>(SelectFiles);
 
         /// <summary>
-        /// The picked set replaces StaticVM.Files rather than adding to it. Busy stays true if
-        /// picking throws, because it is not reset in a finally block.
+        /// The picked set replaces StaticVM.Files rather than adding to it. Busy is reset in a
+        /// finally block, also when picking throws.
         /// </summary>
         private async Task SelectFiles(object obj)
         {
             CVMainVM.Singleton.Busy = true;
-            var service = DependencyService.Get<IFileService>(DependencyFetchTarget.GlobalInstance);
-            Dictionary<string, string> data;
-            List<FileVM> filesTemp;
-            if (StaticVM.FileTransferType == FileType.Files)
+            try
             {
-                filesTemp = (await AndroidFileSelectModal.GetFilesAsync(CVMainVM.Singleton._Page.Navigation)).Select(x =>
+                var service = DependencyService.Get<IFileService>(DependencyFetchTarget.GlobalInstance);
+                Dictionary<string, string> data;
+                List<FileVM> filesTemp;
+                if (StaticVM.FileTransferType == FileType.Files)
                 {
-                    return new FileVM
+                    filesTemp = (await AndroidFileSelectModal.GetFilesAsync(CVMainVM.Singleton._Page.Navigation)).Select(x =>
                     {
-                        File = x,
-                        Uploaded = false
-                    };
-                }).ToList();
-            }
-            else
-                filesTemp = (await service.GetSelectedPhotos(StaticVM.FileTransferType)).Select(x =>
-                {
-                    return new FileVM
-                    {
-                        File = x,
-                        Uploaded = false
-                    };
-                }).ToList();
-
-            if (!CVBilling.IsFullyUnlocked)
-            {
-                // The free version drops files over 10,000,000 bytes, then keeps only the first 20
-                // of the rest. For example, 25 picks with 2 oversized leaves 23 candidates, of
-                // which 3 are dropped, so 5 are excluded in total.
-                var overSizeFiles = filesTemp.Where(x => x.File.Size > 10000000).ToList();
-                var extraFiles = filesTemp.Where(x => !overSizeFiles.Contains(x)).ToList().Skip(20).ToList();
-                var sizeLimit = overSizeFiles.Count + extraFiles.Count;
-                if (sizeLimit > 0)
-                {
-                    overSizeFiles.ForEach(x => filesTemp.Remove(x));
-                    extraFiles.ForEach(x => filesTemp.Remove(x));
-                    await Utilities.ShowMessageAsync(AppRes.v1555fileswereexcludedunlockfullversiontoliftalllimitations.Replace("555", sizeLimit.ToString()), AppRes.v1FreeVersionLimitation, AppRes.v1Ok);
+                        return new FileVM
+                        {
+                            File = x,
+                            Uploaded = false
+                        };
+                    }).ToList();
                 }
-            }
-            StaticVM.PickingFiles = false;
-            StaticVM.Files = new System.Collections.ObjectModel.ObservableCollection<FileVM>(filesTemp);
-            CVMainVM.Singleton.Busy = false;
-            _view.lblFilesSelected.Text = AppRes.v1555FilesSelcted.Replace("555", StaticVM.Files.Count.ToString());
-            data = new Dictionary<string, string>
+                else
+                    filesTemp = (await service.GetSelectedPhotos(StaticVM.FileTransferType)).Select(x =>
+                    {
+                        return new FileVM
+                        {
+                            File = x,
+                            Uploaded = false
+                        };
+                    }).ToList();
+
+                if (!CVBilling.IsFullyUnlocked)
                 {
-                    {"Files No",StaticVM.Files.Count.ToString() },
-                    {"Files No CategoryBy10",(StaticVM.Files.Count/10).ToString() }
-                };
-            Analytics.TrackEvent("Select Files", data);
+                    // The free version drops files over 10,000,000 bytes, then keeps only the first 20
+                    // of the rest. For example, 25 picks with 2 oversized leaves 23 candidates, of
+                    // which 3 are dropped, so 5 are excluded in total.
+                    var overSizeFiles = filesTemp.Where(x => x.File.Size > 10000000).ToList();
+                    var extraFiles = filesTemp.Where(x => !overSizeFiles.Contains(x)).ToList().Skip(20).ToList();
+                    var sizeLimit = overSizeFiles.Count + extraFiles.Count;
+                    if (sizeLimit > 0)
+                    {
+                        overSizeFiles.ForEach(x => filesTemp.Remove(x));
+                        extraFiles.ForEach(x => filesTemp.Remove(x));
+                        await Utilities.ShowMessageAsync(AppRes.v1555fileswereexcludedunlockfullversiontoliftalllimitations.Replace("555", sizeLimit.ToString()), AppRes.v1FreeVersionLimitation, AppRes.v1Ok);
+                    }
+                }
+                StaticVM.PickingFiles = false;
+                StaticVM.Files = new System.Collections.ObjectModel.ObservableCollection<FileVM>(filesTemp);
+                CVMainVM.Singleton.Busy = false;
+                _view.lblFilesSelected.Text = AppRes.v1555FilesSelcted.Replace("555", StaticVM.Files.Count.ToString());
+                data = new Dictionary<string, string>
+                    {
+                        {"Files No",StaticVM.Files.Count.ToString() },
+                        {"Files No CategoryBy10",(StaticVM.Files.Count/10).ToString() }
+                    };
+                Analytics.TrackEvent("Select Files", data);
+            }
+            finally
+            {
+                CVMainVM.Singleton.Busy = false;
+            }
         }
     }
 }

@@ -37,13 +37,12 @@ namespace FileTransferApp.ViewModels.ViewPages
         public ICommand PreviousCMD { get => new Command(Previous); }
         void Previous(object obj)
         {
-            // The timer callback returns true, so it repeats every 30 seconds for the life of the
-            // app, and each tap on Previous starts one more.
+            // The timer callback returns false, so it runs once, 30 seconds after the tap.
             Device.StartTimer(System.TimeSpan.FromSeconds(30), () =>
             {
                 if (!CVBilling.IsFullyUnlocked && SettingsProvider.ShowAds)
                     DependencyService.Get<DepService.IAdsService>().ServerInterstitial(SettingsProvider.UseFAN);
-                return true;
+                return false;
             });
 
             CVMainVM.Singleton.GotoVM(new HomeVM());
@@ -87,9 +86,11 @@ namespace FileTransferApp.ViewModels.ViewPages
                         }
                         catch (Exception ex)
                         {
-                            // If saving fails, execution falls through and the user sees the
-                            // invalid-code message.
+                            // If saving fails, the user is told so.
                             Crashes.TrackError(ex, Utilities.AddProp(Utilities.ErrorInfo(), "contactsCount", contacts.Count.ToString()));
+                            CVMainVM.Singleton.Busy = false;
+                            await Utilities.ShowMessageAsync("The received contacts could not be saved", "Error", AppRes.v1Ok);
+                            return;
                         }
                     }
                 }

@@ -70,8 +70,7 @@ namespace FileTransferApp.ViewModels.ViewPages
 
                 return false;
             });
-            // The subscription is tied to this instance and is never removed here. Each time this
-            // screen is entered, another handler is added for the same message.
+            // The subscription is tied to this instance; OnLeave removes it.
             MessagingCenter.Subscribe<S3JobData>(this, Constants.MSGS.ReceiveFinished.ToString(), async (sender) =>
             {
                 DependencyService.Get<IFileService>().CleanUpTempFiles();
@@ -121,7 +120,7 @@ namespace FileTransferApp.ViewModels.ViewPages
 
         public void OnLeave()
         {
-
+            MessagingCenter.Unsubscribe<S3JobData>(this, Constants.MSGS.ReceiveFinished.ToString());
         }
 
 

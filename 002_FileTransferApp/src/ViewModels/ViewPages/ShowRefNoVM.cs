@@ -22,6 +22,7 @@ namespace FileTransferApp.ViewModels.ViewPages
     public class ShowRefNoVM : IBaseVM
     {
         private ShowRefNo _view;
+        private bool _left;
 
         public View CreateView()
         {
@@ -39,11 +40,13 @@ namespace FileTransferApp.ViewModels.ViewPages
                 // same instant still get distinct server folders.
                 var folder = System.DateTime.Now.GetDTTM() + System.Guid.NewGuid().ToString().Replace("-","");
                 // Each file keeps its device path for reading and gets its server path under the
-                // job folder; files sharing a file name map to the same server path.
-                var files = StaticVM.Files.Select(x => new S3JobFileData()
+                // job folder; a file whose name an earlier file has gets its position added, as in
+                // "a-2.jpg".
+                var files = StaticVM.Files.Select((x, i) => new S3JobFileData()
                 {
                     DeviceFullPath = x.File.Path,
-                    ServerFulldPath = folder + "/" + Path.GetFileName(x.File.Path),
+                    ServerFulldPath = folder + "/" + (StaticVM.Files.Take(i).Any(y => Path.GetFileName(y.File.Path) == Path.GetFileName(x.File.Path))
+                        ? Path.GetFileNameWithoutExtension(x.File.Path) + "-" + i + Path.GetExtension(x.File.Path) : Path.GetFileName(x.File.Path)),
                     Done = false,
                     Size = x.File.Size,
                     UID = System.Guid.NewGuid().ToString()
@@ -95,9 +98,9 @@ namespace FileTransferApp.ViewModels.ViewPages
                     TimeAdded = System.DateTime.Now
                 });
                 Analytics.TrackEvent("Sending Contacts");
-                // Repeats every 30 seconds because the callback always returns true; nothing shown
-                // here stops it.
+                // Repeats every 30 seconds while this screen shows; leaving it stops the timer.
                 Device.StartTimer(System.TimeSpan.FromSeconds(30),()=> {
+                    if (_left) return false;
                     if (!CVBilling.IsFullyUnlocked && SettingsProvider.ShowAds)
                         DependencyService.Get<IAdsService>().ServerInterstitial(SettingsProvider.UseFAN);
                     return true;
@@ -108,10 +111,11 @@ namespace FileTransferApp.ViewModels.ViewPages
         }
 
         /// <summary>
-        /// Only the files path subscribed, so only it unsubscribes.
+        /// Only the files path subscribed, so only it unsubscribes. The contacts path's timer stops.
         /// </summary>
         public void OnLeave()
         {
+            _left = true;
             if (StaticVM.TransferType == TransferType.Files)
             {
                 MessagingCenter.Unsubscribe<BaseVM>(this, Constants.MSGS.StartUpload.ToString());

@@ -38,11 +38,12 @@ namespace FileTransferApp.ViewModels.ViewPages
                 });
             };
 
-            // The timer stops by returning false once every file is counted as uploaded.
+            // The timer stops by returning false once every file is counted as uploaded, or once
+            // the job is cleared.
             Device.StartTimer(System.TimeSpan.FromSeconds(1), () =>
             {
                 var t = System.DateTime.Now.Subtract(startTime);
-                if (StaticVM.NoOfFilesUploaded < StaticVM.Files.Count)
+                if (StaticVM.CurrentJob != null && StaticVM.NoOfFilesUploaded < StaticVM.Files.Count)
                 {
                     _view.lblBytes.Text= AmazonS3Utils.TotalBytesProcessed.Bytes().Humanize("0.0MB") + "/" + AmazonS3Utils.TotalBytesToProcess.Bytes().Humanize("0.0MB");
                     // Guards the division; before any totals are known the bar keeps its previous
@@ -63,7 +64,7 @@ namespace FileTransferApp.ViewModels.ViewPages
                 return false;
             });
 
-            // Temp files are removed before the summary screen is shown.
+            // Temp files are removed before the summary screen is shown. OnLeave removes the subscription.
             MessagingCenter.Subscribe<CVData.Contracts.Models.S3.S3JobData>(this, Constants.MSGS.UploadFinished.ToString(), async (sender) =>
             {
                 DependencyService.Get<IFileService>().CleanUpTempFiles();
@@ -89,7 +90,7 @@ namespace FileTransferApp.ViewModels.ViewPages
 
         public void OnLeave()
         {
-
+            MessagingCenter.Unsubscribe<CVData.Contracts.Models.S3.S3JobData>(this, Constants.MSGS.UploadFinished.ToString());
         }
 
         public ICommand CancelCMD => new Command(Cancel);
