@@ -52,8 +52,8 @@ namespace FileTransferApp.Helpers.Utils
         public static int RemainingFiles;
         private static bool _Halt;
         /// <summary>
-        /// Counts 10-second receive ticks in which the listing did not grow past lastCount. Once it
-        /// passes 180 (about 1800 s), the receive is abandoned.
+        /// Counts 10-second receive ticks in which the listed and received files together did not
+        /// grow past lastCount. Once it passes 180 (about 1800 s), the receive is abandoned.
         /// </summary>
         static int noFileCounter = 0;
         static int lastCount = 0;
@@ -442,9 +442,10 @@ namespace FileTransferApp.Helpers.Utils
                 //get all obejects under the job folder
                 var response = await GetFilesListAsync(StaticVM.CurrentJob.Folder);
 
-                // The counter is reset only when the listing grows, while the sender still uploads.
-                // An unchanged listing counts toward the timeout.
-                if (response.Count <= lastCount)
+                // The counter is reset only when the listing grows, while the sender still uploads,
+                // or another download has finished. A tick with neither counts toward the timeout.
+                var count = response.Count + Tasks.Count(x => x.Done == true);
+                if (count <= lastCount)
                 {
                     noFileCounter++;
                     if (noFileCounter > 180)
@@ -462,7 +463,7 @@ namespace FileTransferApp.Helpers.Utils
                 else
                 {
                     noFileCounter = 0;
-                    lastCount = response.Count;
+                    lastCount = count;
                 }
 
                 // In optimized mode a file already on the phone is not received again and counts as done.
