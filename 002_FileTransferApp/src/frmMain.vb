@@ -383,7 +383,7 @@ Public Class frmMain
 
                         If m_unzip Then
                             ' Files already in the destination, from an earlier unzip, are replaced.
-                            Using archive As IO.Compression.ZipArchive = IO.Compression.ZipFile.OpenRead(System.IO.Path.Combine(destination, zipfilename))
+                            Using archive As IO.Compression.ZipArchive = IO.Compression.ZipFile.OpenRead(fullpath)
                                 For Each entry As IO.Compression.ZipArchiveEntry In archive.Entries
                                     Dim target As String = IO.Path.GetFullPath(IO.Path.Combine(destination, entry.FullName))
                                     If Not target.StartsWith(IO.Path.GetFullPath(destination)) Then Throw New IOException("Extracting " & entry.FullName & " would put it outside the destination")

@@ -82,27 +82,20 @@ Public Class DesktopJobsTests
             server.Settings()
             File.WriteAllText(Path.Combine(server.Waiting, "one.txt"), "1")
             File.WriteAllText(Path.Combine(server.Waiting, "two.txt"), "2")
-            Dim messages = RunClosingMessageBoxes(Sub()
-                                                      Using frm As New frmMain()
-                                                          frm.Show()
-                                                          Find(Of CheckBox)(frm, "cbSingle").Checked = True
-                                                          Find(Of CheckBox)(frm, "cbUnzip").Checked = True
-                                                          Find(Of Button)(frm, "btnDownload").PerformClick()
-                                                      End Using
-                                                  End Sub)
-            Assert.Equal({"Complete!: Zip downloaded: files.zip"}, messages)
+            Dim downloadAll As Action = Sub()
+                                            Using frm As New frmMain()
+                                                frm.Show()
+                                                Find(Of CheckBox)(frm, "cbSingle").Checked = True
+                                                Find(Of CheckBox)(frm, "cbUnzip").Checked = True
+                                                Find(Of Button)(frm, "btnDownload").PerformClick()
+                                            End Using
+                                        End Sub
+            Assert.Equal({"Complete!: Zip downloaded: files.zip"}, RunClosingMessageBoxes(downloadAll))
             Assert.True(File.Exists(Path.Combine(server.Client, "files.zip")))
             Assert.Equal("1", File.ReadAllText(Path.Combine(server.Client, "one.txt")))
             ' A second download and unzip replaces the files of the first.
             File.WriteAllText(Path.Combine(server.Waiting, "one.txt"), "1 again")
-            messages = RunClosingMessageBoxes(Sub()
-                                                  Using frm As New frmMain()
-                                                      frm.Show()
-                                                      Find(Of CheckBox)(frm, "cbUnzip").Checked = True
-                                                      Find(Of Button)(frm, "btnDownload").PerformClick()
-                                                  End Using
-                                              End Sub)
-            Assert.Equal({"Complete!: Zip downloaded: files.zip"}, messages)
+            Assert.Equal({"Complete!: Zip downloaded: files.zip"}, RunClosingMessageBoxes(downloadAll))
             Assert.Equal("1 again", File.ReadAllText(Path.Combine(server.Client, "one.txt")))
             Assert.Equal("2", File.ReadAllText(Path.Combine(server.Client, "two.txt")))
         End Using

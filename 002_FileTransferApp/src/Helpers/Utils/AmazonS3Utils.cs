@@ -473,7 +473,6 @@ namespace FileTransferApp.Helpers.Utils
 
                 //get list of objects to be processed according to a couple of rules
                 var newTasks = response.Where(x => !Tasks.Any(y => y.Key == x.Key))
-                    .Where(x => Constants.OptimizedMode ? !File.Exists(DestinationPath + x.Key.GetLastPathItem()) : true)
                     .Take(Constants.MaxActiveTransferTasks - activeTasksNo).ToList();
 
                 Utilities.Log($"Try Receive response={response.Count} newTasks={newTasks.Count}");
