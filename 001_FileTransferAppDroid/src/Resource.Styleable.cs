@@ -1,7 +1,7 @@
 #pragma warning disable 1591
 
 namespace FileTransferApp.Droid {
-	// The Styleable arrays that Resource.3.Designer.cs fills in its static constructor; their
+	// The Styleable arrays that Resource.Styleable.Designer.cs fills in its static constructor; their
 	// declarations were not among the designer files.
 	public partial class Resource {
 		public partial class Styleable {
