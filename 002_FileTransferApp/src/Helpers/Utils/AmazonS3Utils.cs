@@ -63,8 +63,7 @@ namespace FileTransferApp.Helpers.Utils
         /// </summary>
         public static CognitoAWSCredentials Credentials()
         {
-            var cred = new CognitoAWSCredentials(Constants.AWSIdentityPoolID, Amazon.RegionEndpoint.USWest2);
-            return cred;
+            return new CognitoAWSCredentials(Constants.AWSIdentityPoolID, Amazon.RegionEndpoint.USWest2);
         }
 
         public static async Task<List<S3Object>> GetFilesListAsync(string folder)
@@ -203,15 +202,14 @@ namespace FileTransferApp.Helpers.Utils
                 Tasks.Remove(x);
             });
 
-            // Despite its name, this counts finished uploads. NoOfFilesToTransfer is the number
-            // still in flight.
-            var activeTasksNo = Tasks.Where(x => x.Done == true).Count();
-            var NoOfFilesToTransfer = Tasks.Count - activeTasksNo;
+            // Finished uploads, and the uploads still in flight.
+            var finishedTasksNo = Tasks.Where(x => x.Done == true).Count();
+            var activeTasksNo = Tasks.Count - finishedTasksNo;
 
-            Utilities.Log($"Sending File Tasks={Tasks.Count} done={activeTasksNo} StaticVM.CurrentJob.Files.Count={StaticVM.CurrentJob.Files.Count}");
+            Utilities.Log($"Sending File Tasks={Tasks.Count} done={finishedTasksNo} StaticVM.CurrentJob.Files.Count={StaticVM.CurrentJob.Files.Count}");
             // The job is complete only when the number of finished tasks equals the job's file
             // count.
-            if (activeTasksNo == StaticVM.CurrentJob.Files.Count)
+            if (finishedTasksNo == StaticVM.CurrentJob.Files.Count)
             {
                 _done = true;
                 if (sharedS3Client != null)
@@ -238,7 +236,7 @@ namespace FileTransferApp.Helpers.Utils
             // Files already holding a task (running or finished) are skipped. The number taken
             // fills the free slots: with a maximum of 3 and 1 in flight, 2 start.
             var toProcess = StaticVM.Files.Where(x => !Tasks.Any(y => y.Key == KeyOf(x.File.Path)))
-                .Take(Constants.MaxActiveTransferTasks - NoOfFilesToTransfer)
+                .Take(Constants.MaxActiveTransferTasks - activeTasksNo)
                 .Select(p =>
                 {
 
@@ -268,7 +266,7 @@ namespace FileTransferApp.Helpers.Utils
                                 await fileTransferUtility.UploadAsync(req);
                                 p.Uploaded = true;
 
-                                Utilities.Log($"task to send {p.File.Path.ToString()} size {p.File.Size} Finished successfully");
+                                Utilities.Log($"task to send {p.File.Path} size {p.File.Size} Finished successfully");
                                 var t = Tasks.FirstOrDefault(x => x.Key == req.Key);
                                 if (t != null)
                                     t.Done = true;
@@ -354,14 +352,13 @@ namespace FileTransferApp.Helpers.Utils
                 StaticVM.NoOfFilesReceived = 0;
 
                 var fs = DependencyService.Get<IFileService>();
-                // FileType 2 goes to the documents folder. Every other type goes to the gallery
-                // path.
-                DestinationPath = StaticVM.CurrentJob.FileType == 2 ? fs.GetDocumentPath() : fs.GetGalleryPath();
+                // Files go to the documents folder. Every other type goes to the gallery path.
+                DestinationPath = StaticVM.CurrentJob.FileType == (int)FileType.Files ? fs.GetDocumentPath() : fs.GetGalleryPath();
 
                 Utilities.Log($"DestinationPath={DestinationPath}");
 
-                var probList = StaticVM.CurrentJob.Files.Select(x => new ProgressInfo() { File = x, Size = x.Size.GetValueOrDefault(), Processed = 0 }).ToList();
-                probList.ForEach(x =>
+                var progressList = StaticVM.CurrentJob.Files.Select(x => new ProgressInfo() { File = x, Size = x.Size.GetValueOrDefault(), Processed = 0 }).ToList();
+                progressList.ForEach(x =>
                 {
                     // The progress key must match the path the download writes to. On iOS this is
                     // the app's local data folder. Elsewhere it is DestinationPath plus the server
@@ -430,8 +427,8 @@ namespace FileTransferApp.Helpers.Utils
             {
                 // This is measured before failed entries are removed, so failed entries still take
                 // up slots during this pass.
-                var reqCountNotDone = Tasks.Where(x => x.Done == true).Count();
-                var activeTasksNo = Tasks.Count - reqCountNotDone;
+                var finishedTasksNo = Tasks.Where(x => x.Done == true).Count();
+                var activeTasksNo = Tasks.Count - finishedTasksNo;
 
                 //remove failed previous tasks
                 Tasks.Where(x => x.Done == null).ToList().ForEach(x =>
@@ -522,10 +519,9 @@ namespace FileTransferApp.Helpers.Utils
             var name = "";
             try
             {
-                var bucketName = "tc2photos";
                 var getObjectRequest = new GetObjectRequest
                 {
-                    BucketName = bucketName ?? "",
+                    BucketName = Constants.BucketName,
                     Key = obj.Key
                 };
                 Utilities.Log("Receiving " + obj.Key);
