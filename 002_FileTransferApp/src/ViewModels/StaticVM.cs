@@ -31,10 +31,7 @@ namespace FileTransferApp.ViewModels
         public static Dictionary<string, string> DarkColorMap => CVColors.ReplaceMapColorBtnBG(DarkColor.ToHex().Substring(3));
         public static Dictionary<string, string> LightColorMap => CVColors.ReplaceMapColorBtnBG(LightColor.ToHex().Substring(3));
         public static Dictionary<string, string> HCColorMap => CVColors.ReplaceMapColorBtnBG(HCColor.ToHex().Substring(3));
-        /// <summary>
-        /// Despite the name, this map is built from gray.
-        /// </summary>
-        public static Dictionary<string, string> RedColor => CVColors.ReplaceMapColorBtnBG(Color.Gray.ToHex().Substring(3));
+        public static Dictionary<string, string> GrayColorMap => CVColors.ReplaceMapColorBtnBG(Color.Gray.ToHex().Substring(3));
 
         /// <summary>
         /// Setting either counter raises OnUpdate even when the value is unchanged; OnUpdate holds

@@ -28,14 +28,14 @@ namespace FileTransferApp.ViewModels.ViewPages
         public string MessageText { get => _MessageText; set => SetField(ref _MessageText, value); }
         public IBaseVM NextViewVM { get; set; }
         public IBaseVM BackViewVM { get; set; }
-        public ICommand PreviousCMD => new Command(new Action<object>(Previous));
+        public ICommand PreviousCMD => new Command(Previous);
 
         private void Previous(object obj)
         {
             CVMainVM.Singleton.GotoVM(BackViewVM);
         }
 
-        public ICommand NextCMD => new Command(new Action<object>(Next));
+        public ICommand NextCMD => new Command(Next);
 
         public Func<bool> NextCondition { get; set; }
         public Action MessageAction { get; set; }

@@ -35,7 +35,7 @@ namespace FileTransferApp.ViewModels.ViewPages
         {
         }
 
-        public ICommand RateCMD => new Command(new Action<object>(Rate));
+        public ICommand RateCMD => new Command(Rate);
 
         /// <summary>
         /// Launcher.OpenAsync is not awaited, so the catch only sees synchronous failures; faults
@@ -60,14 +60,14 @@ namespace FileTransferApp.ViewModels.ViewPages
             }
             }
 
-        public ICommand PreviousCMD => new Command(new Action<object>(Previous));
+        public ICommand PreviousCMD => new Command(Previous);
 
         private void Previous(object obj)
         {
             CVMainVM.Singleton.GotoVM(new ChooseFilesVM());
         }
 
-        public ICommand NextCMD => new Command(new Action<object>(Next));
+        public ICommand NextCMD => new Command(Next);
 
         private async void Next(object obj)
         {

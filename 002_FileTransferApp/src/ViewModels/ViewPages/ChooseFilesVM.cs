@@ -52,20 +52,20 @@ namespace FileTransferApp.ViewModels.ViewPages
         {
 
         }
-        public ICommand UnlockCMD => new Command(new Action<object>(Unlock));
+        public ICommand UnlockCMD => new Command(Unlock);
         private async void Unlock(object obj)
         {
             await _view.Navigation.PushModalAsync(new UnlockModal());
         }
 
-        public ICommand PreviousCMD => new Command(new Action<object>(Previous));
+        public ICommand PreviousCMD => new Command(Previous);
 
         private void Previous(object obj)
         {
             CVMainVM.Singleton.GotoVM(new HomeVM());
         }
 
-        public ICommand NextCMD => new Command(new Action<object>(Next));
+        public ICommand NextCMD => new Command(Next);
 
         private async void Next(object obj)
         {
@@ -124,17 +124,16 @@ namespace FileTransferApp.ViewModels.ViewPages
                     // which 3 are dropped, so 5 are excluded in total.
                     var overSizeFiles = filesTemp.Where(x => x.File.Size > 10000000).ToList();
                     var extraFiles = filesTemp.Where(x => !overSizeFiles.Contains(x)).ToList().Skip(20).ToList();
-                    var sizeLimit = overSizeFiles.Count + extraFiles.Count;
-                    if (sizeLimit > 0)
+                    var excludedCount = overSizeFiles.Count + extraFiles.Count;
+                    if (excludedCount > 0)
                     {
                         overSizeFiles.ForEach(x => filesTemp.Remove(x));
                         extraFiles.ForEach(x => filesTemp.Remove(x));
-                        await Utilities.ShowMessageAsync(AppRes.v1555fileswereexcludedunlockfullversiontoliftalllimitations.Replace("555", sizeLimit.ToString()), AppRes.v1FreeVersionLimitation, AppRes.v1Ok);
+                        await Utilities.ShowMessageAsync(AppRes.v1555fileswereexcludedunlockfullversiontoliftalllimitations.Replace("555", excludedCount.ToString()), AppRes.v1FreeVersionLimitation, AppRes.v1Ok);
                     }
                 }
                 StaticVM.PickingFiles = false;
                 StaticVM.Files = new System.Collections.ObjectModel.ObservableCollection<FileVM>(filesTemp);
-                CVMainVM.Singleton.Busy = false;
                 _view.lblFilesSelected.Text = AppRes.v1555FilesSelcted.Replace("555", StaticVM.Files.Count.ToString());
                 data = new Dictionary<string, string>
                     {

@@ -34,8 +34,8 @@ namespace FileTransferApp.ViewModels.ViewPages
             Analytics.TrackEvent("Entering Home...");
             // Counter that numbers the "Home at" analytics events, so the last event received
             // shows how far entry got.
-            int _a = 0;
-            Analytics.TrackEvent($"Home at {_a++}");
+            int step = 0;
+            Analytics.TrackEvent($"Home at {step++}");
             // On iOS the Files button is removed and the remaining buttons are moved up to fill
             // its rows.
             if (Device.RuntimePlatform == Device.iOS)
@@ -51,9 +51,9 @@ namespace FileTransferApp.ViewModels.ViewPages
                 _view.lblTitle.IsVisible = true;
                 _view.row1.Height = new GridLength(52);
             }
-            Analytics.TrackEvent($"Home at {_a++}");
+            Analytics.TrackEvent($"Home at {step++}");
             var fileServ = DependencyService.Get<IFileService>();
-            Analytics.TrackEvent($"Home at {_a++}");
+            Analytics.TrackEvent($"Home at {step++}");
             // Both Granted and Limited must be reported true, so a failure of either check shows
             // the prompt.
             if (!fileServ.CheckPermissions(CVData.Contracts.Enums.PermissionStatus.Granted) || !fileServ.CheckPermissions(CVData.Contracts.Enums.PermissionStatus.Limited))
@@ -86,9 +86,9 @@ namespace FileTransferApp.ViewModels.ViewPages
                 // may call GotoVM a second time during the same entry.
                 CVMainVM.Singleton.GotoVM(vm);
             }
-            Analytics.TrackEvent($"Home at {_a++}");
+            Analytics.TrackEvent($"Home at {step++}");
             var cs = DependencyService.Get<DepService.IContactService>();
-            Analytics.TrackEvent($"Home at {_a++}");
+            Analytics.TrackEvent($"Home at {step++}");
             if (!cs.CheckPermissions(CVData.Contracts.Enums.PermissionStatus.Granted) || !cs.CheckPermissions(CVData.Contracts.Enums.PermissionStatus.Limited))
             {
                 var vm = new ActionMessageVM()
@@ -117,7 +117,7 @@ namespace FileTransferApp.ViewModels.ViewPages
                 StaticVM.HCColor = Color.White;
                 CVMainVM.Singleton.GotoVM(vm);
             }
-            Analytics.TrackEvent($"Home at {_a++}");
+            Analytics.TrackEvent($"Home at {step++}");
             Utilities.Log("Done entering Home...");
 
             // Full unlock hides the unlock panel and shows Help in its place.

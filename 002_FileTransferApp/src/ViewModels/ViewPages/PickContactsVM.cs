@@ -119,14 +119,14 @@ namespace FileTransferApp.ViewModels.ViewPages
             return _view;
         }
 
-        public ICommand PreviousCMD => new Command(new Action<object>(Previous));
+        public ICommand PreviousCMD => new Command(Previous);
 
         private void Previous(object obj)
         {
             CVMainVM.Singleton.GotoVM(new HomeVM());
         }
 
-        public ICommand NextCMD => new Command(new Action<object>(Next));
+        public ICommand NextCMD => new Command(Next);
 
         private async void Next(object obj)
         {

@@ -57,7 +57,7 @@ namespace FileTransferApp.ViewModels.ViewPages
                     // A zero total would make the division meaningless, so the progress bar is
                     // left as it is.
                     if (AmazonS3Utils.TotalBytesToProcess > 0)
-                        _view.Progress.Progress = (double)AmazonS3Utils.TotalBytesProcessed / (double)AmazonS3Utils.TotalBytesToProcess;
+                        _view.Progress.Progress = (double)AmazonS3Utils.TotalBytesProcessed / AmazonS3Utils.TotalBytesToProcess;
                     try
                     {
                         _view.lblTimeElapsed.Text = secs.Seconds().Humanize(1);
@@ -84,9 +84,8 @@ namespace FileTransferApp.ViewModels.ViewPages
                     Utilities.Log(Newtonsoft.Json.JsonConvert.SerializeObject(StaticVM.CurrentJob));
                     // Falls back to StaticVM.Files when no current job is set. If Files is also
                     // null, this line throws.
-                    var no = StaticVM.CurrentJob?.Files.Count ?? StaticVM.Files.Count;
-                    var fileCount = no.ToString();
-                    vm.TitleText = AppRes.v1Successfullyreceived555files.Replace("555", fileCount);
+                    var fileCount = StaticVM.CurrentJob?.Files.Count ?? StaticVM.Files.Count;
+                    vm.TitleText = AppRes.v1Successfullyreceived555files.Replace("555", fileCount.ToString());
                     try
                     {
                         vm.MessageText = $"{AppRes.v1TotalTime} {secs.Seconds().Humanize(1)}\r\n\r\n{AppRes.v1PressNexttocontinue}";

@@ -106,25 +106,24 @@ namespace FileTransferApp.ViewModels.ViewPages
         void ShowUploadFinished()
         {
             var t = System.DateTime.Now.Subtract(startTime);
-            var adsvm = new ActionMessageVM() { Icon = "resource://FileTransferApp.GFX.finish.svg"};
-            adsvm.NextViewVM = new HomeVM();
+            var vm = new ActionMessageVM() { Icon = "resource://FileTransferApp.GFX.finish.svg"};
+            vm.NextViewVM = new HomeVM();
             // Falls back to the selected file count when the job is already null.
-            var filesno = StaticVM.CurrentJob?.Files.Count ?? StaticVM.Files.Count;
-            var no = filesno + "";
+            var fileCount = StaticVM.CurrentJob?.Files.Count ?? StaticVM.Files.Count;
             // Sizes are summed as stored; a missing size adds nothing.
             var totalbytes= StaticVM.CurrentJob?.Files.Select(x => x.Size).Sum() ?? 0;
-            adsvm.TitleText = AppRes.v1Sending555filesfinished.Replace("555", no);
+            vm.TitleText = AppRes.v1Sending555filesfinished.Replace("555", fileCount.ToString());
             
             try
             {
-                adsvm.MessageText = AppRes.v1TotalTime + " " + t.TotalSeconds.Seconds().Humanize(maxUnit: Humanizer.Localisation.TimeUnit.Week, minUnit: Humanizer.Localisation.TimeUnit.Millisecond) + "\r\n"
+                vm.MessageText = AppRes.v1TotalTime + " " + t.TotalSeconds.Seconds().Humanize(maxUnit: Humanizer.Localisation.TimeUnit.Week, minUnit: Humanizer.Localisation.TimeUnit.Millisecond) + "\r\n"
                     + AppRes.v1TotalSize + " " + totalbytes.Bytes().Humanize("0.0MB") + "\r\n" + AppRes.v1PressNexttocontinue;
             }
             catch { }
-            adsvm.NextCondition = () => true;
+            vm.NextCondition = () => true;
             // Must follow the reads above, since it sets CurrentJob to null.
             CleanUp();
-            CVMainVM.Singleton.GotoVM(adsvm);
+            CVMainVM.Singleton.GotoVM(vm);
             if (!CVBilling.IsFullyUnlocked && SettingsProvider.ShowAds)
                 DependencyService.Get<IAdsService>().ServerInterstitial(SettingsProvider.UseFAN);
         }

@@ -54,18 +54,18 @@ namespace FileTransferApp.ViewModels.ViewPages
         /// </summary>
         bool CheckConnection()
         {
-            var goToHome = new WelcomeVM();
+            var welcome = new WelcomeVM();
             if (!Utilities.IsConnected())
             {
                 Analytics.TrackEvent("No internet!");
-                var adsvm = new ActionMessageVM() { Icon = "resource://FileTransferApp.GFX.disconnect.svg" };
-                adsvm.BackViewVM = null;
-                adsvm.NextViewVM = goToHome;
-                adsvm.TitleText = AppRes.v1NotConnected;
-                adsvm.MessageText = AppRes.v1ThisMobileisnotconnectedtotheinternet + "\r\n\r\n" + AppRes.v2PleaseConnecttotheinternetthentapthenextbutton;
-                adsvm.MessageAction = () => { };
-                adsvm.NextCondition = () => Utilities.IsConnected();
-                CVMainVM.Singleton.GotoVM(adsvm);
+                var vm = new ActionMessageVM() { Icon = "resource://FileTransferApp.GFX.disconnect.svg" };
+                vm.BackViewVM = null;
+                vm.NextViewVM = welcome;
+                vm.TitleText = AppRes.v1NotConnected;
+                vm.MessageText = AppRes.v1ThisMobileisnotconnectedtotheinternet + "\r\n\r\n" + AppRes.v2PleaseConnecttotheinternetthentapthenextbutton;
+                vm.MessageAction = () => { };
+                vm.NextCondition = () => Utilities.IsConnected();
+                CVMainVM.Singleton.GotoVM(vm);
                 return false;
             }
             return true;
