@@ -16,9 +16,7 @@ namespace FileTransferApp.Droid.Services
             if (fsi == null || !fsi.Exists)
                 return false;
 
-            bool IsHiddenFile = (fsi.Attributes & FileAttributes.Hidden) == FileAttributes.Hidden;
-
-            return !IsHiddenFile;
+            return (fsi.Attributes & FileAttributes.Hidden) != FileAttributes.Hidden;
         }    
     }
 }

@@ -17,7 +17,7 @@ namespace FileTransferApp.Translation
 		const string ResourceId = "FileTransferApp.Translation.AppRes";
 
 		private static readonly Lazy<ResourceManager> resmgr = new Lazy<ResourceManager>(
-		() => new ResourceManager("FileTransferApp.Translation.AppRes", typeof(TranslationExtension).GetTypeInfo().Assembly));
+		() => new ResourceManager(ResourceId, typeof(TranslationExtension).GetTypeInfo().Assembly));
 
 		public string Text { get; set; }
 
