@@ -21,7 +21,7 @@ Public Class IsoStoreSettings
         Try
 
             Dim AppData As String = clsTraceLog.AppDataPath()
-            Dim OldAppDatapath As String = IO.Path.Combine(clsTraceLog.OLdAppDataPath(), File)
+            Dim OldAppDatapath As String = IO.Path.Combine(clsTraceLog.OldAppDataPath(), File)
             m_strFile = IO.Path.Combine(AppData, File)
 
             ' A file at the old location is moved only once. It is copied only when no file exists
@@ -175,7 +175,7 @@ Public Class IsoStoreSettings
 
                     '  The final step is to call Deserialize and cast the
                     '  XmlSerializer results to the proper type.
-                    val = DirectCast(serializer.Deserialize(CType(reader, System.Xml.XmlReader)), t)
+                    val = DirectCast(serializer.Deserialize(reader), t)
 
                     '  Clean up after ourselves...
                     reader.Close()
@@ -369,7 +369,7 @@ Public Class IsoStoreSettings
 
                     '  The final step is to call Deserialize and cast the
                     '  XmlSerializer results to the proper type.
-                    val = DirectCast(serializer.Deserialize(CType(reader, System.Xml.XmlReader)), T)
+                    val = DirectCast(serializer.Deserialize(reader), T)
 
                     '  Clean up after ourselves...
                     reader.Close()

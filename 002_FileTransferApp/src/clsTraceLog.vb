@@ -10,7 +10,7 @@ Public Class clsTraceLog
     Private Shared debugFile As String = "DebugLog"
     Private Shared debugExtension As String = ".txt"
 
-    Public Shared Function OLdAppDataPath() As String
+    Public Shared Function OldAppDataPath() As String
         Return Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\Calvavio Energy\FileTransfer\Settings\"
     End Function
 

@@ -261,10 +261,10 @@ Public Class frmMain
             Else 'Upload path
 
                 Dim dirname As String = System.IO.Path.GetDirectoryName(Path)
-                Dim fileExtension As String = System.IO.Path.GetFileName(Path)
+                Dim filePattern As String = System.IO.Path.GetFileName(Path)
 
                 Dim lstFilesNotTransfered As New List(Of String)
-                Dim filelist() As String = Directory.GetFiles(dirname, fileExtension,
+                Dim filelist() As String = Directory.GetFiles(dirname, filePattern,
                                                               SearchOption.TopDirectoryOnly)
 
                 'Check if there are more than 1 file : Iterate through the folder and send 1 file at

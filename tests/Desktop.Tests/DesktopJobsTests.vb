@@ -292,7 +292,7 @@ Public Class DesktopJobsTests
         recovered.Flush()
         Assert.Equal("h", New IsoStoreSettings("Broken.Config").ReadSetting("Host"))
 
-        Dim oldFolder As String = clsTraceLog.OLdAppDataPath()
+        Dim oldFolder As String = clsTraceLog.OldAppDataPath()
         Directory.CreateDirectory(oldFolder)
         Dim oldFile As String = Path.Combine(oldFolder, "Moved.Config")
         Dim newFile As String = Path.Combine(clsTraceLog.AppDataPath(), "Moved.Config")
